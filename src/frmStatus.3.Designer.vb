@@ -1,0 +1,4 @@
+Partial Class frmStatus
+    Inherits System.Windows.Forms.Form
+
+End Class
