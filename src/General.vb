@@ -107,6 +107,15 @@ Public Module General
     End Sub
 
     ''' <summary>
+    ''' The values compareDates returns.
+    ''' </summary>
+    Public Enum DateCompareType
+        Equal = 0
+        Later = 1
+        Passed = 2
+    End Enum
+
+    ''' <summary>
     ''' Returns 1 when Date1 is later, 2 when Date1 is earlier and 0 when the dates are equal. An
     ''' earlier date gives 2, not -1, so the result cannot be used as the sign of a comparison.
     ''' </summary>
