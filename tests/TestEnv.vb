@@ -1,0 +1,43 @@
+Imports System.Collections.ObjectModel
+Imports System.Reflection
+
+''' <summary>
+''' Gives each test a fresh settings folder and runs the program's forms as a start without
+''' command-line arguments does (the runner's own arguments are hidden from My.Application).
+''' </summary>
+Public Module TestEnv
+    Public ReadOnly RepoRoot As String = FindRepoRoot()
+
+    Private Function FindRepoRoot() As String
+        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(dir, "db", "autoMinder5.sql"))
+            dir = Path.GetDirectoryName(dir)
+        Loop
+        Return dir
+    End Function
+
+    '''<summary>The program's default form instances (My.Forms), as its own code reaches them.</summary>
+    Friend ReadOnly Property Program As autoMinder.Agent.My.MyProject.MyForms
+        Get
+            Return autoMinder.Agent.My.MyProject.Forms
+        End Get
+    End Property
+
+    Public Sub Init()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", NewFolder())
+        Ui.Run(Sub() GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance) _
+                   .SetValue(autoMinder.Agent.My.MyProject.Application, New ReadOnlyCollection(Of String)(New String() {})))
+        autoMinder.Agent.General.bParamStart = False
+        Ui.Messages.Clear()
+    End Sub
+
+    Public Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "amtest-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    Public Function Settings() As autoMinder.Agent.AppSettings
+        Return New autoMinder.Agent.AppSettings(autoMinder.Agent.AppSettings.Config.PrivateFile)
+    End Function
+End Module
