@@ -44,7 +44,7 @@ Public Class frmParola
             Exit Sub
         End If
 
-        If GetNumarInregistrari("Utilizatori", "Utilizator='" & Replace(TextBox1.Text, "'", "''") & "' AND Parola='" & Replace(autoMinder.Agent.RC4.Encrypt(TextBox2.Text, "RC4_KEY_PLACEHOLDER"), "'", "''") & "'") = 0 Then
+        If GetNumarInregistrari("Utilizatori", "Utilizator='" & Replace(TextBox1.Text, "'", "''") & "' AND Parola='" & Replace(autoMinder.Agent.RC4.Encrypt(TextBox2.Text, "ENCRYPTION_KEY_PLACEHOLDER"), "'", "''") & "'") = 0 Then
             Me.Cursor = Cursors.Arrow
             MsgBox("Parola veche este incorectă!", MsgBoxStyle.Exclamation, "autoMinder")
             TextBox2.Focus()
@@ -84,7 +84,7 @@ Public Class frmParola
             Exit Sub
         End If
 
-        SchimbaParola(TextBox1.Text, RC4.Encrypt(TextBox2.Text, "RC4_KEY_PLACEHOLDER"), RC4.Encrypt(TextBox3.Text, "RC4_KEY_PLACEHOLDER"))
+        SchimbaParola(TextBox1.Text, RC4.Encrypt(TextBox2.Text, "ENCRYPTION_KEY_PLACEHOLDER"), RC4.Encrypt(TextBox3.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
 
         MsgBox("Parola a fost schimbată cu succes!", MsgBoxStyle.Information, "autoMinder")
 

@@ -83,7 +83,7 @@ Partial Public Class frmStatus
             sUtilizatorCurent = usrPreferences.GetSetting("Utilizator")
             ToolStripStatusLabel4.Text = "Utilizator: " & sUtilizatorCurent
             '---------------------------------------
-            Dim ConnString As String = RC4.Decrypt(usrPreferences.GetSetting("StringConnectare"), "RC4_KEY_PLACEHOLDER")
+            Dim ConnString As String = RC4.Decrypt(usrPreferences.GetSetting("StringConnectare"), "ENCRYPTION_KEY_PLACEHOLDER")
             If Not ConnString = "" Then
                 My.Settings.UserMyconnectionstring = ConnString
                 My.Settings.Save()

@@ -121,7 +121,7 @@ Partial Public Class frmStatus
 
             For nRow As Integer = 0 To dgvNotificariUtilaje.Rows.Count - 1
                 sEmailMessage += vbCrLf & vbCrLf & "Utilaj: " & dgvNotificariUtilaje.Rows(nRow).Cells(1).Value.ToString & vbCrLf & _
-                 "Notificări: " & vbCrLf & dgvNotificariUtilaje.Rows(nRow).Cells(2).Value.ToString
+                 "Notificări: " & vbCrLf & dgvNotificariUtilaje.Rows(nRow).Cells(3).Value.ToString
             Next
 
             sEmailMessage += vbCrLf & vbCrLf & "Vă mulțumesc, " & vbCrLf & General.sFROM_Name
