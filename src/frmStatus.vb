@@ -1668,10 +1668,9 @@ Partial Public Class frmStatus
 
                             ' The stay ends at DataTransfer plus NrZileImobilizare days, so 01.03
                             ' plus 10 gives 11.03. Unlike the other checks, this one compares with
-                            ' Now, time of day included, and treats a result of 1 as overdue.
-                            ' NrZileImobilizare goes through CDbl, so fractional days shift the
-                            ' end by hours. A NULL in either column throws.
-                            If compareDates(CDate(DataTransfer).AddDays(CDbl(zile)), Now) = 1 Then
+                            ' Now, time of day included. NrZileImobilizare goes through CDbl, so
+                            ' fractional days shift the end by hours. A NULL in either column throws.
+                            If compareDates(CDate(DataTransfer).AddDays(CDbl(zile)), Now) = 2 Then
                                 nodeAuto.Nodes.Add("imobilizare_depasita" & ID.ToString, "Perioada de imobilizare în service a fost depăşită!", 27, 27)
                                 nodeAuto.Nodes.Item("imobilizare_depasita" & ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1

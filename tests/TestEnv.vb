@@ -40,4 +40,9 @@ Public Module TestEnv
     Public Function Settings() As autoMinder.Agent.AppSettings
         Return New autoMinder.Agent.AppSettings(autoMinder.Agent.AppSettings.Config.PrivateFile)
     End Function
+
+    ''' <summary>Points the program's saved connection string at the stand-in's autoMinder5, as a log-in does.</summary>
+    Public Sub UseDatabase(sql As SqlServerStandIn)
+        autoMinder.Agent.My.MySettings.Default.UserMyconnectionstring = String.Format("Data Source={0};Initial Catalog=autoMinder5;User Id={1};Password={2};MultipleActiveResultSets=True", sql.Server, SqlServerStandIn.Login, SqlServerStandIn.Password)
+    End Sub
 End Module
