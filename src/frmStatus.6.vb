@@ -618,6 +618,12 @@ Partial Public Class frmStatus
         pbNotificari.Visible = False
         chkDoarAlerteDepasite.Visible = True
         lblSecundeRamase.Visible = False
+        ' The counters follow the alerts in the tree: red ones are overdue, dark orange ones in
+        ' their notice period.
+        For Each tnUtilaj As TreeNode In tvUtilaje.Nodes
+            nUtilaje_AlerteExpirate += tnUtilaj.Nodes.Cast(Of TreeNode).Count(Function(tn) tn.ForeColor = Color.Red)
+            nUtilaje_AlerteInPerioadaNotificare += tnUtilaj.Nodes.Cast(Of TreeNode).Count(Function(tn) tn.ForeColor = Color.DarkOrange)
+        Next
         ' The tree is fully expanded so every child node is visible without clicking each machine.
         tvUtilaje.ExpandAll()
         Cursor = Cursors.Arrow
