@@ -2,9 +2,14 @@ Imports autoMinder.Agent
 
 <Collection("UI")>
 Public Class LoginTests
+    Implements IDisposable
 
     Public Sub New()
         TestEnv.Init()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        TestEnv.CloseForms()
     End Sub
 
     <Fact>
@@ -21,7 +26,48 @@ Public Class LoginTests
                    Assert.Equal("autoMinderTest", Program.frmLogin.ComboBox3.Text)
                    Assert.Equal("dispecer", Program.frmLogin.TextBox1.Text)
                    Assert.Equal("secret", Program.frmLogin.TextBox2.Text)
-                   Program.frmLogin.Close()
                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AdminIsAdmittedWhileThereAreNoUsersAndTheSettingsAreSaved()
+        Using db As New SqlServerStandIn()
+            Ui.Run(Sub()
+                       Program.frmLogin.Show()
+                       Program.frmLogin.CheckBox1.Checked = True
+                       TestEnv.LogIn(db.Server, "admin", "admin")
+                       Assert.True(Program.frmStatus.Visible)
+                       Assert.Equal("Utilizator: admin", Program.frmStatus.ToolStripStatusLabel4.Text)
+                   End Sub)
+            Dim s As AppSettings = TestEnv.Settings()
+            Assert.Equal(db.Server, s.GetSetting("Server"))
+            Assert.Equal("autoMinder5", s.GetSetting("BazaDeDate"))
+            Assert.Equal("admin", s.GetSetting("Utilizator"))
+            Assert.Equal("admin", RC4.Decrypt(s.GetSetting("Parola"), "ENCRYPTION_KEY_PLACEHOLDER"))
+            Assert.Contains(db.Server, autoMinder.Agent.My.MySettings.Default.autoMinderConnectionString)
+            Assert.Empty(Ui.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LoginRefusesEachMistakeWithItsMessage()
+        Using db As New SqlServerStandIn()
+            Fleet.User(db, 1, "ion", "parola1", "Administrator", False)
+            Fleet.User(db, 2, "ana", "parola2", "Operator", False)
+            Dim refused = Sub(server As String, user As String, password As String, message As String)
+                              Ui.Messages.Clear()
+                              Ui.Run(Sub() TestEnv.LogIn(server, user, password))
+                              Assert.Equal(message, Ui.Messages.Single())
+                              Ui.Run(Sub() Assert.False(Program.frmStatus.Visible))
+                          End Sub
+            refused(db.Server, "", "parola1", "Introduceţi utilizatorul!")
+            refused(db.Server, "ion", "", "Introduceţi parola!")
+            refused("", "ion", "parola1", "Introduceţi serverul pe care se află baza de date!")
+            refused("localhost,1", "ion", "parola1", "Conectarea la server a eşuat!")
+            refused(db.Server, "nimeni", "parola1", "Utilizatorul nu există în baza de date!")
+            refused(db.Server, "ion", "gresita", "Parola este incorectă!")
+            refused(db.Server, "ana", "parola2", "Doar utilizatorii de tip 'Administrator' pot accesa această aplicație!")
+            refused(db.Server, "admin", "admin", "Utilizatorul nu există în baza de date!")
+        End Using
     End Sub
 End Class

@@ -45,4 +45,23 @@ Public Module TestEnv
     Public Sub UseDatabase(sql As SqlServerStandIn)
         autoMinder.Agent.My.MySettings.Default.UserMyconnectionstring = String.Format("Data Source={0};Initial Catalog=autoMinder5;User Id={1};Password={2};MultipleActiveResultSets=True", sql.Server, SqlServerStandIn.Login, SqlServerStandIn.Password)
     End Sub
+
+    '''<summary>Fills the login window as a user does and presses OK (on the UI thread).</summary>
+    Public Sub LogIn(server As String, user As String, password As String)
+        Program.frmLogin.Show()
+        Program.frmLogin.ComboBox4.Text = server
+        Program.frmLogin.ComboBox3.Text = "autoMinder5"
+        Program.frmLogin.TextBox1.Text = user
+        Program.frmLogin.TextBox2.Text = password
+        Program.frmLogin.Button1.PerformClick()
+    End Sub
+
+    '''<summary>Closes every window the program left open, as its close button does.</summary>
+    Public Sub CloseForms()
+        Ui.Run(Sub()
+                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                       If Not f.IsDisposed Then f.Close()
+                   Next
+               End Sub)
+    End Sub
 End Module
