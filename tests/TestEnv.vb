@@ -28,6 +28,9 @@ Public Module TestEnv
         Ui.Run(Sub() GetType(ApplicationServices.ConsoleApplicationBase).GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance) _
                    .SetValue(autoMinder.Agent.My.MyProject.Application, New ReadOnlyCollection(Of String)(New String() {})))
         autoMinder.Agent.General.bParamStart = False
+        ' A fresh start: DoCheckUp_Angajati adds to its counters without resetting them.
+        autoMinder.Agent.General.nAngajati_AlerteExpirate = 0
+        autoMinder.Agent.General.nAngajati_AlerteInPerioadaNotificare = 0
         Ui.Messages.Clear()
     End Sub
 
@@ -56,12 +59,14 @@ Public Module TestEnv
         Program.frmLogin.Button1.PerformClick()
     End Sub
 
-    '''<summary>Closes every window the program left open, as its close button does.</summary>
+    '''<summary>Closes every window the program left open, as its close button does, and disposes the default forms.</summary>
     Public Sub CloseForms()
         Ui.Run(Sub()
                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                        If Not f.IsDisposed Then f.Close()
                    Next
+                   Program.frmStatus = Nothing
+                   Program.frmLogin = Nothing
                End Sub)
     End Sub
 End Module
