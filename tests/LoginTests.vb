@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports autoMinder.Agent
 
 <Collection("UI")>
@@ -68,6 +69,51 @@ Public Class LoginTests
             refused(db.Server, "ion", "gresita", "Parola este incorectă!")
             refused(db.Server, "ana", "parola2", "Doar utilizatorii de tip 'Administrator' pot accesa această aplicație!")
             refused(db.Server, "admin", "admin", "Utilizatorul nu există în baza de date!")
+        End Using
+    End Sub
+
+    ''' <summary>Signs this machine's user in to the Kerberos realm that stands in for Windows sign-in, with the stand-in's service key.</summary>
+    Private Shared Sub SignIn(db As SqlServerStandIn)
+        Dim start As New ProcessStartInfo("bash", """" & Path.Combine(TestEnv.RepoRoot, "stubs", "kerberos", "realm.sh") & """ " & db.Port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using realm As Process = Process.Start(start)
+            realm.StandardOutput.ReadToEnd()
+            realm.WaitForExit()
+            Assert.Equal(0, realm.ExitCode)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DatabasesOfTheServerAreListedWithWindowsSignIn()
+        Using db As New SqlServerStandIn("--create Arhiva=""" & Path.Combine(TestEnv.RepoRoot, "db", "autoMinder5.sql") & """")
+            SignIn(db)
+            Ui.Run(Sub()
+                       Program.frmLogin.Show()
+                       Program.frmLogin.TabControl1.SelectedIndex = 1
+                       Program.frmLogin.ComboBox4.Text = db.Server
+                       Program.frmLogin.Button15.PerformClick()
+                       Assert.Equal({"Arhiva", "autoMinder5"}, Program.frmLogin.ComboBox3.Items.Cast(Of DataRowView).Select(Function(r) r("name").ToString()))
+                   End Sub)
+            Assert.Empty(Ui.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutASignInTheDatabaseListShowsTheError()
+        Using db As New SqlServerStandIn()
+            SignIn(db)
+            Environment.SetEnvironmentVariable("KRB5CCNAME", "FILE:" & Path.Combine(TestEnv.NewFolder(), "no-ticket"))
+            Try
+                Ui.Run(Sub()
+                           Program.frmLogin.Show()
+                           Program.frmLogin.TabControl1.SelectedIndex = 1
+                           Program.frmLogin.ComboBox4.Text = db.Server
+                           Program.frmLogin.Button15.PerformClick()
+                           Assert.Equal(0, Program.frmLogin.ComboBox3.Items.Count)
+                       End Sub)
+            Finally
+                Environment.SetEnvironmentVariable("KRB5CCNAME", Nothing)
+            End Try
+            Assert.StartsWith("Cannot authenticate using Kerberos.", Ui.Messages.Single())
         End Using
     End Sub
 End Class
