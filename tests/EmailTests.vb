@@ -2,15 +2,7 @@ Imports autoMinder.Agent
 
 <Collection("UI")>
 Public Class EmailTests
-    Implements IDisposable
-
-    Public Sub New()
-        TestEnv.Init()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        TestEnv.CloseForms()
-    End Sub
+    Inherits ProgramTest
 
     ''' <summary>Saves what the Opțiuni dialog saves, pointing the agent at the test's SMTP server.</summary>
     Private Shared Sub UseMailServer(smtp As SmtpServer)

@@ -3,15 +3,7 @@ Imports autoMinder.Agent
 
 <Collection("UI")>
 Public Class LoginTests
-    Implements IDisposable
-
-    Public Sub New()
-        TestEnv.Init()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        TestEnv.CloseForms()
-    End Sub
+    Inherits ProgramTest
 
     <Fact>
     Public Sub LoginWindowShowsTheSavedSettings()
@@ -114,6 +106,18 @@ Public Class LoginTests
                 Environment.SetEnvironmentVariable("KRB5CCNAME", Nothing)
             End Try
             Assert.StartsWith("Cannot authenticate using Kerberos.", Ui.Messages.Single())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SearchFindsTheServerInstancesOfThisMachine()
+        Using db As New SqlServerStandIn("--instance AMTEST")
+            Ui.Run(Sub()
+                       Program.frmLogin.Show()
+                       Program.frmLogin.TabControl1.SelectedIndex = 1
+                       Program.frmLogin.Button4.PerformClick()
+                       Assert.Contains(Environment.MachineName & "\AMTEST", Program.frmLogin.ComboBox4.Items.Cast(Of String))
+                   End Sub)
         End Using
     End Sub
 End Class

@@ -2,15 +2,7 @@ Imports autoMinder.Agent
 
 <Collection("UI")>
 Public Class PasswordTests
-    Implements IDisposable
-
-    Public Sub New()
-        TestEnv.Init()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        TestEnv.CloseForms()
-    End Sub
+    Inherits ProgramTest
 
     <Fact>
     Public Sub APasswordThatMustChangeIsChangedAndTheNewOneLogsIn()

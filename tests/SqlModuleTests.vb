@@ -2,10 +2,7 @@ Imports autoMinder.Agent
 
 <Collection("UI")>
 Public Class SqlModuleTests
-
-    Public Sub New()
-        TestEnv.Init()
-    End Sub
+    Inherits ProgramTest
 
     <Fact>
     Public Sub SqlModuleReadsTheSchemaAndRowsThroughTheServer()

@@ -2,15 +2,7 @@ Imports autoMinder.Agent
 
 <Collection("UI")>
 Public Class StatusTests
-    Implements IDisposable
-
-    Public Sub New()
-        TestEnv.Init()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        TestEnv.CloseForms()
-    End Sub
+    Inherits ProgramTest
 
     ''' <summary>The alerts under each top node of a tree, as "colour: text".</summary>
     Private Shared Function Alerts(tree As TreeView) As List(Of String)

@@ -6,10 +6,11 @@ Imports System.Reflection
 ''' command-line arguments does (the runner's own arguments are hidden from My.Application).
 ''' </summary>
 Public Module TestEnv
+    Public ReadOnly BinFolder As String = Path.GetDirectoryName(GetType(TestEnv).Assembly.Location)
     Public ReadOnly RepoRoot As String = FindRepoRoot()
 
     Private Function FindRepoRoot() As String
-        Dim dir As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim dir As String = BinFolder
         Do Until File.Exists(Path.Combine(dir, "db", "autoMinder5.sql"))
             dir = Path.GetDirectoryName(dir)
         Loop
@@ -62,11 +63,17 @@ Public Module TestEnv
     '''<summary>Closes every window the program left open, as its close button does, and disposes the default forms.</summary>
     Public Sub CloseForms()
         Ui.Run(Sub()
+                   ' Mono's NotifyIcon does not join the form's components, so a closed form leaves its
+                   ' tray icon to a finalizer that would run after the display is gone: disposed here.
+                   Dim forms As Object = Program
+                   Dim icons = forms.GetType().GetFields(BindingFlags.Instance Or BindingFlags.Public).Select(Function(f) f.GetValue(forms)).OfType(Of Form)() _
+                                    .Select(Function(f) f.GetType().GetField("_NotifyIcon1", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(f)).OfType(Of NotifyIcon)().ToList()
                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
                        If Not f.IsDisposed Then f.Close()
                    Next
                    Program.frmStatus = Nothing
                    Program.frmLogin = Nothing
+                   icons.ForEach(Sub(icon) icon.Dispose())
                End Sub)
     End Sub
 End Module

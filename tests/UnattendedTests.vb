@@ -6,14 +6,11 @@ Imports System.Diagnostics
 ''' </summary>
 <Collection("UI")>
 Public Class UnattendedTests
-
-    Public Sub New()
-        TestEnv.Init()
-    End Sub
+    Inherits ProgramTest
 
     ''' <summary>Runs autoMinderAgent.exe with "tip|mod|server|db|user|pass|..." and returns log.txt.</summary>
     Private Shared Function RunAgent(ParamArray fields As String()) As String
-        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim folder As String = TestEnv.BinFolder
         Dim log As String = Path.Combine(folder, "log.txt")
         File.Delete(log)
         Dim start As New ProcessStartInfo("mono", """" & Path.Combine(folder, "autoMinderAgent.exe") & """ """ & String.Join("|", fields) & """") With {.UseShellExecute = False}
