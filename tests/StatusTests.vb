@@ -84,4 +84,18 @@ Public Class StatusTests
                    End Sub)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AServiceStayIsOverdueOnlyOnceItsDaysHavePassed()
+        Using db As New SqlServerStandIn()
+            Fleet.Vehicle(db, 1, "Service", "B-03-SRV", "Iveco", "Daily", "Ion Popescu")
+            Fleet.Vehicle(db, 2, "Service", "B-04-SRV", "MAN", "TGX", "Ana Ionescu")
+            db.Exec("INSERT INTO Istoric_Transferuri VALUES (1, 1, 10, @p0)", Fleet.Day(-30))
+            db.Exec("INSERT INTO Istoric_Transferuri VALUES (2, 2, 10, @p0)", Fleet.Day(-1))
+            Ui.Run(Sub()
+                       TestEnv.LogIn(db.Server, "admin", "admin")
+                       Assert.Equal({"Red: Iveco Daily (B-03-SRV) / Perioada de imobilizare în service a fost depăşită!"}, Alerts(Program.frmStatus.tvAutovehicule))
+                   End Sub)
+        End Using
+    End Sub
 End Class
