@@ -68,9 +68,16 @@ Public Class SqlServerStandIn
         End Get
     End Property
 
+    ''' <summary>The agent's own connection string to autoMinder5 on this server.</summary>
+    Public ReadOnly Property ConnectionString As String
+        Get
+            Return String.Format("Data Source={0};Initial Catalog=autoMinder5;User Id={1};Password={2};MultipleActiveResultSets=True", Server, Login, Password)
+        End Get
+    End Property
+
     ''' <summary>Runs one statement with @p0, @p1... bound to the values given.</summary>
     Public Sub Exec(sql As String, ParamArray values As Object())
-        Using cn As New SqlConnection(String.Format("Data Source={0};Initial Catalog=autoMinder5;User Id={1};Password={2}", Server, Login, Password))
+        Using cn As New SqlConnection(ConnectionString)
             cn.Open()
             Using cmd As New SqlCommand(sql, cn)
                 For i As Integer = 0 To values.Length - 1
@@ -82,7 +89,7 @@ Public Class SqlServerStandIn
     End Sub
 
     Public Function Scalar(sql As String) As Object
-        Using cn As New SqlConnection(String.Format("Data Source={0};Initial Catalog=autoMinder5;User Id={1};Password={2}", Server, Login, Password))
+        Using cn As New SqlConnection(ConnectionString)
             cn.Open()
             Using cmd As New SqlCommand(sql, cn)
                 Return cmd.ExecuteScalar()

@@ -47,7 +47,7 @@ Public Module TestEnv
 
     ''' <summary>Points the program's saved connection string at the stand-in's autoMinder5, as a log-in does.</summary>
     Public Sub UseDatabase(sql As SqlServerStandIn)
-        autoMinder.Agent.My.MySettings.Default.UserMyconnectionstring = String.Format("Data Source={0};Initial Catalog=autoMinder5;User Id={1};Password={2};MultipleActiveResultSets=True", sql.Server, SqlServerStandIn.Login, SqlServerStandIn.Password)
+        autoMinder.Agent.My.MySettings.Default.UserMyconnectionstring = sql.ConnectionString
     End Sub
 
     '''<summary>Fills the login window as a user does and presses OK (on the UI thread).</summary>
