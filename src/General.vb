@@ -228,8 +228,8 @@ Public Module General
 
     ''' <summary>
     ''' Unlike the HTML and text exports, this writes every column, including hidden ones. Every
-    ''' cell is typed String, and each cell value is converted with ToString, so a Nothing value
-    ''' throws.
+    ''' cell is typed String, and headers and values are escaped as XML text; an empty value is
+    ''' written as an empty cell.
     ''' </summary>
     Public Sub ExportXML(sFileName As String, theDGV As DataGridView)
         ' Passing False as the append argument overwrites an existing file instead of appending to
@@ -277,13 +277,13 @@ Public Module General
         vFileWriter.Write("   <Column ss:StyleID=""s62""/>")
         vFileWriter.Write("<Row>")
         For intDGVColumn As Integer = 0 To theDGV.Columns.Count - 1
-            vFileWriter.Write("<Cell><Data ss:Type=""String"">" & theDGV.Columns(intDGVColumn).HeaderText & "</Data></Cell>")
+            vFileWriter.Write("<Cell><Data ss:Type=""String"">" & System.Security.SecurityElement.Escape(theDGV.Columns(intDGVColumn).HeaderText) & "</Data></Cell>")
         Next
         vFileWriter.Write("</Row>")
         For intDGVRow As Integer = 0 To theDGV.Rows.Count - 1
             vFileWriter.Write("<Row>")
             For intDGVColumn As Integer = 0 To theDGV.Columns.Count - 1
-                vFileWriter.Write("<Cell><Data ss:Type=""String"">" & theDGV.Rows(intDGVRow).Cells(intDGVColumn).Value.ToString & "</Data></Cell>")
+                vFileWriter.Write("<Cell><Data ss:Type=""String"">" & System.Security.SecurityElement.Escape(Convert.ToString(theDGV.Rows(intDGVRow).Cells(intDGVColumn).Value)) & "</Data></Cell>")
             Next
             vFileWriter.Write("</Row>")
         Next

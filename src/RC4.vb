@@ -41,7 +41,7 @@ Module RC4
             Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
             Return encoding.GetString(ms.ToArray)
         Catch ex As Exception
-            Return ex.Message
+            Return ""
         End Try
 
     End Function

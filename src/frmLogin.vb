@@ -255,7 +255,7 @@ Skip:
 
         Dim reg As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(sPath)
         Dim instances() As String = Nothing
-        If reg IsNot Nothing Then instances = TryCast(reg.GetValue("InstalledInstances"), String())
+        If reg IsNot Nothing Then instances = TryCast(reg.GetValue("InstalledInstances"), String()) : reg.Close()
 
         If instances IsNot Nothing AndAlso instances.GetUpperBound(0) >= 0 Then
             For Each instance As String In instances
@@ -295,12 +295,13 @@ Skip:
                 .DisplayMember = "name"
             End With
 
-            oCN.Close()
             Me.Cursor = Cursors.Arrow
 
         Catch ex As Exception
             Me.Cursor = Cursors.Arrow
             MessageBox.Show(ex.Message)
+        Finally
+            If oCN IsNot Nothing Then oCN.Close()
         End Try
     End Sub
 
@@ -329,12 +330,13 @@ Skip:
                 .DisplayMember = "name"
             End With
 
-            oCN.Close()
             Me.Cursor = Cursors.Arrow
 
         Catch ex As Exception
             Me.Cursor = Cursors.Arrow
             MessageBox.Show(ex.Message)
+        Finally
+            If oCN IsNot Nothing Then oCN.Close()
         End Try
     End Sub
 
@@ -394,7 +396,7 @@ Skip:
                 End If
             Else
                 If sUsername <> "admin" Then
-                    MsgBox("Utilizatorul nu există în baza de date!", MsgBoxStyle.Exclamation, "autoMinder")
+                    LogIt("Utilizatorul nu există în baza de date!")
                     Me.Cursor = Cursors.Arrow
                     End
                 Else
@@ -402,7 +404,7 @@ Skip:
                 End If
 
                 If sPassword <> "admin" Then
-                    MsgBox("Utilizatorul nu există în baza de date!", MsgBoxStyle.Exclamation, "autoMinder")
+                    LogIt("Utilizatorul nu există în baza de date!")
                     Me.Cursor = Cursors.Arrow
                     End
                 Else

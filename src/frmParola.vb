@@ -84,7 +84,7 @@ Public Class frmParola
             Exit Sub
         End If
 
-        SchimbaParola(TextBox1.Text, RC4.Encrypt(TextBox2.Text, "ENCRYPTION_KEY_PLACEHOLDER"), RC4.Encrypt(TextBox3.Text, "ENCRYPTION_KEY_PLACEHOLDER"))
+        If Not SchimbaParola(TextBox1.Text, RC4.Encrypt(TextBox2.Text, "ENCRYPTION_KEY_PLACEHOLDER"), RC4.Encrypt(TextBox3.Text, "ENCRYPTION_KEY_PLACEHOLDER")) Then Exit Sub
 
         MsgBox("Parola a fost schimbată cu succes!", MsgBoxStyle.Information, "autoMinder")
 
@@ -94,7 +94,7 @@ Public Class frmParola
 
     End Sub
 
-    Private Sub SchimbaParola(ByVal sUtilizatorLogin As String, ByVal sParolaVeche As String, ByVal sParolaNoua As String)
+    Private Function SchimbaParola(ByVal sUtilizatorLogin As String, ByVal sParolaVeche As String, ByVal sParolaNoua As String) As Boolean
         Dim sConnectionString As String = My.Settings.autoMinderConnectionString
         Dim connection As SqlConnection
         Dim command As New SqlCommand
@@ -113,15 +113,17 @@ Public Class frmParola
             command.Parameters.AddWithValue("@Utilizator", If(sUtilizatorLogin, ""))
             command.Parameters.AddWithValue("@ParolaVeche", If(sParolaVeche, ""))
             command.ExecuteNonQuery()
+            SchimbaParola = True
 
             Me.Cursor = Cursors.Arrow
         Catch ex As Exception
             Me.Cursor = Cursors.Arrow
+            SchimbaParola = False
             MsgBox("Eroare (SchimbaParola): " & vbCrLf & "Sursă: " & ex.Source & vbCrLf & "Mesaj: " & ex.Message, MsgBoxStyle.Exclamation, "autoMinder")
         Finally
             connection.Close()
             connection.Dispose()
             command.Dispose()
         End Try
-    End Sub
+    End Function
 End Class

@@ -124,7 +124,11 @@ Partial Public Class frmStatus
             SQLReader.Close()
 
         Catch exc As Exception
-            MsgBox("Eroare 'DoCheckUp_Licente': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            If General.bParamStart Then
+                General.LogIt("Eroare 'DoCheckUp_Licente': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message)
+            Else
+                MsgBox("Eroare 'DoCheckUp_Licente': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            End If
         Finally
             ' The connection is closed even when reading failed.
             SQLConnection.Close()
@@ -238,7 +242,11 @@ Partial Public Class frmStatus
             SQLReader.Close()
 
         Catch exc As Exception
-            MsgBox("Eroare 'DoCheckUp_Contracte': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            If General.bParamStart Then
+                General.LogIt("Eroare 'DoCheckUp_Contracte': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message)
+            Else
+                MsgBox("Eroare 'DoCheckUp_Contracte': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            End If
         Finally
             SQLConnection.Close()
             SQLConnection.Dispose()
@@ -470,7 +478,11 @@ Partial Public Class frmStatus
                     End While
                     SQLReader2.Close()
                 Catch exc As Exception
-                    MsgBox("Eroare 'info remorci': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If General.bParamStart Then
+                        General.LogIt("Eroare 'info remorci': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message)
+                    Else
+                        MsgBox("Eroare 'info remorci': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     SQLConnection2.Close()
                     SQLConnection2.Dispose()
@@ -485,7 +497,11 @@ Partial Public Class frmStatus
             End While
             SQLReader.Close()
         Catch exc As Exception
-            MsgBox("Eroare 'DoCheckUp_Remorci': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            If General.bParamStart Then
+                General.LogIt("Eroare 'DoCheckUp_Remorci': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message)
+            Else
+                MsgBox("Eroare 'DoCheckUp_Remorci': " & vbCrLf & vbCrLf & "Sursă: " & exc.Source & vbCrLf & "Mesaj: " & exc.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            End If
         Finally
             SQLConnection.Close()
             SQLConnection.Dispose()

@@ -13,7 +13,7 @@ Partial Public Class frmStatus
         Dim ts As TimeSpan = Date.Now() - starttime
         Dim secondsleft As Integer = (ts.TotalSeconds / pbNotificari.Value) * (pbNotificari.Maximum - pbNotificari.Value)
         Dim tsEstimated As TimeSpan = TimeSpan.FromSeconds(secondsleft)
-        lblSecundeRamase.Text = tsEstimated.Minutes.ToString().PadLeft(2, "0") + ":" + tsEstimated.Seconds.ToString().PadLeft(2, "0")
+        lblSecundeRamase.Text = Int(tsEstimated.TotalMinutes).ToString().PadLeft(2, "0") + ":" + tsEstimated.Seconds.ToString().PadLeft(2, "0")
         Application.DoEvents()
     End Sub
 
@@ -393,22 +393,27 @@ Partial Public Class frmStatus
                 '---------------------------------------
 
                 If dgvNotificariAutovehicule.Rows(i).Cells(3).Value.ToString <> "-" Then
-                    Dim mailAddress2 As New System.Net.Mail.MailAddress(dgvNotificariAutovehicule.Rows(i).Cells(3).Value.ToString, dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString)
-                    eMail.To.Add(mailAddress2)
+                    Try
+                        Dim mailAddress2 As New System.Net.Mail.MailAddress(dgvNotificariAutovehicule.Rows(i).Cells(3).Value.ToString, dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString)
+                        eMail.To.Add(mailAddress2)
 
-                    eMail.Subject = "În atenţia Domnului/Doamnei " & dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString & ", alerte autoMinder - " & dgvNotificariAutovehicule.Rows(i).Cells(1).Value.ToString
+                        eMail.Subject = "În atenţia Domnului/Doamnei " & dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString & ", alerte autoMinder - " & dgvNotificariAutovehicule.Rows(i).Cells(1).Value.ToString
 
-                    Dim sMesajNotificare As String = "Stimate Domnule/ Stimată Doamnă, " & vbCrLf & vbCrLf & "Următoarele alerte pentru autovehiculul " & dgvNotificariAutovehicule.Rows(i).Cells(1).Value.ToString & ", necesită atenția dumneavoastră:" & vbCrLf & dgvNotificariAutovehicule.Rows(i).Cells(5).Value.ToString & vbCrLf & vbCrLf & "Vă mulțumesc, " & vbCrLf & sFROM_Name
-                    Dim myRevisionNumber As System.Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version()
-                    sMesajNotificare = sMesajNotificare & vbCrLf & vbCrLf & "Acest mesaj a fost expediat folosind autoMinder Agent v" & myRevisionNumber.Major & "." & myRevisionNumber.Minor & "." & myRevisionNumber.Build & "." & myRevisionNumber.Revision
-                    sMesajNotificare = sMesajNotificare & vbCrLf & "www.alerte-flota.example"
+                        Dim sMesajNotificare As String = "Stimate Domnule/ Stimată Doamnă, " & vbCrLf & vbCrLf & "Următoarele alerte pentru autovehiculul " & dgvNotificariAutovehicule.Rows(i).Cells(1).Value.ToString & ", necesită atenția dumneavoastră:" & vbCrLf & dgvNotificariAutovehicule.Rows(i).Cells(5).Value.ToString & vbCrLf & vbCrLf & "Vă mulțumesc, " & vbCrLf & sFROM_Name
+                        Dim myRevisionNumber As System.Version = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version()
+                        sMesajNotificare = sMesajNotificare & vbCrLf & vbCrLf & "Acest mesaj a fost expediat folosind autoMinder Agent v" & myRevisionNumber.Major & "." & myRevisionNumber.Minor & "." & myRevisionNumber.Build & "." & myRevisionNumber.Revision
+                        sMesajNotificare = sMesajNotificare & vbCrLf & "www.alerte-flota.example"
 
 
-                    eMail.Body = sMesajNotificare
-                    eMail.IsBodyHtml = False
+                        eMail.Body = sMesajNotificare
+                        eMail.IsBodyHtml = False
 
-                    SmtpClient_.Send(eMail)
-                    nEmailuriExpediateCatreDestinatar += 1
+                        SmtpClient_.Send(eMail)
+                        nEmailuriExpediateCatreDestinatar += 1
+                    Catch exEmail As Exception
+                        LogIt("Eroare la expediere către '" & dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString & "': " & exEmail.Message)
+                        nEmailuriNEexpediate += 1
+                    End Try
                 Else
                     LogIt("Adresa de e-mail (" & dgvNotificariAutovehicule.Rows(i).Cells(3).Value.ToString & ") a șoferului '" & dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString & "', nu este validă! Mesajul nu a fost transmis!")
                     nEmailuriNEexpediate += 1

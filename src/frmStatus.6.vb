@@ -48,6 +48,8 @@ Partial Public Class frmStatus
         ' SqlConnection because a connection can serve only one open data reader at a time unless
         ' multiple active result sets are enabled.
         Connection = New SqlConnection(strConn)
+        ' Kept apart so the Finally below still closes it after Connection moves to the sections.
+        Dim ConnectionUtilaje As SqlConnection = Connection
         ' An exception that reaches this outer Catch ends the loop over all remaining machines.
         ' Examples are a failed cast on IndexCurent or an error reading the machine row. Errors
         ' raised inside one of the six section Try blocks skip only that section for the current
@@ -610,6 +612,8 @@ Partial Public Class frmStatus
         Finally
             Connection.Close()
             Connection.Dispose()
+            ConnectionUtilaje.Close()
+            ConnectionUtilaje.Dispose()
             Command.Dispose()
         End Try
 

@@ -13,8 +13,8 @@ Partial Public Class frmStatus
     ''' </summary>
     Private Sub DoCheckUp_Autovehicule()
         Me.Cursor = Cursors.WaitCursor
-        ' With bParamStart set, the run writes to LogIt instead of showing the balloon, and the
-        ' first four sections log their errors instead of showing a message box.
+        ' With bParamStart set, the run writes to LogIt instead of showing the balloon, and every
+        ' section logs its errors instead of showing a message box.
         If bParamStart Then
             LogIt("--------------------------------------------")
             LogIt("Se verifică status notificări autovehicule.")
@@ -67,6 +67,8 @@ Partial Public Class frmStatus
         ' open reader per connection unless MARS is enabled, so each section below opens its own
         ' connection instead of running a command on this one.
         conNotificari = New SqlConnection(ConStrNotificari)
+        ' Kept apart so the Finally below still closes it after conNotificari moves to the sections.
+        Dim conAutovehicule As SqlConnection = conNotificari
         Try
             conNotificari.Open()
             cmdNotificari = conNotificari.CreateCommand
@@ -478,9 +480,11 @@ Partial Public Class frmStatus
                     End While
                     drImpozit.Close()
                 Catch exImpozit As Exception
-                    ' From this section on, errors always go to a message box, whether or not
-                    ' bParamStart is set.
-                    MsgBox("Eroare 'IMPOZIT': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exImpozit.Source & vbCrLf & "Mesaj: " & exImpozit.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'IMPOZIT': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exImpozit.Source & vbCrLf & "Mesaj: " & exImpozit.Message)
+                    Else
+                        MsgBox("Eroare 'IMPOZIT': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exImpozit.Source & vbCrLf & "Mesaj: " & exImpozit.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -527,7 +531,11 @@ Partial Public Class frmStatus
                     End While
                     drDDP.Close()
                 Catch exCtrlDDP As Exception
-                    MsgBox("Eroare 'DDP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCtrlDDP.Source & vbCrLf & "Mesaj: " & exCtrlDDP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'DDP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCtrlDDP.Source & vbCrLf & "Mesaj: " & exCtrlDDP.Message)
+                    Else
+                        MsgBox("Eroare 'DDP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCtrlDDP.Source & vbCrLf & "Mesaj: " & exCtrlDDP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -582,7 +590,11 @@ Partial Public Class frmStatus
                     End While
                     drMDP.Close()
                 Catch exMDP As Exception
-                    MsgBox("Eroare 'MDP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exMDP.Source & vbCrLf & "Mesaj: " & exMDP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'MDP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exMDP.Source & vbCrLf & "Mesaj: " & exMDP.Message)
+                    Else
+                        MsgBox("Eroare 'MDP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exMDP.Source & vbCrLf & "Mesaj: " & exMDP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -633,7 +645,11 @@ Partial Public Class frmStatus
                     End While
                     drCASCO.Close()
                 Catch exCASCO As Exception
-                    MsgBox("Eroare 'CASCO': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCASCO.Source & vbCrLf & "Mesaj: " & exCASCO.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'CASCO': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCASCO.Source & vbCrLf & "Mesaj: " & exCASCO.Message)
+                    Else
+                        MsgBox("Eroare 'CASCO': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCASCO.Source & vbCrLf & "Mesaj: " & exCASCO.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -683,7 +699,11 @@ Partial Public Class frmStatus
                     End While
                     drCASCOplati.Close()
                 Catch exCASCOplati As Exception
-                    MsgBox("Eroare 'plăți CASCO': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCASCOplati.Source & vbCrLf & "Mesaj: " & exCASCOplati.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'plăți CASCO': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCASCOplati.Source & vbCrLf & "Mesaj: " & exCASCOplati.Message)
+                    Else
+                        MsgBox("Eroare 'plăți CASCO': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCASCOplati.Source & vbCrLf & "Mesaj: " & exCASCOplati.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -733,7 +753,11 @@ Partial Public Class frmStatus
                     End While
                     drRCA.Close()
                 Catch exRCA As Exception
-                    MsgBox("Eroare 'RCA': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exRCA.Source & vbCrLf & "Mesaj: " & exRCA.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'RCA': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exRCA.Source & vbCrLf & "Mesaj: " & exRCA.Message)
+                    Else
+                        MsgBox("Eroare 'RCA': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exRCA.Source & vbCrLf & "Mesaj: " & exRCA.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -783,7 +807,11 @@ Partial Public Class frmStatus
                     End While
                     drCMR.Close()
                 Catch exCMR As Exception
-                    MsgBox("Eroare 'CMR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCMR.Source & vbCrLf & "Mesaj: " & exCMR.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'CMR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCMR.Source & vbCrLf & "Mesaj: " & exCMR.Message)
+                    Else
+                        MsgBox("Eroare 'CMR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCMR.Source & vbCrLf & "Mesaj: " & exCMR.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -833,7 +861,11 @@ Partial Public Class frmStatus
                     End While
                     drCMRplati.Close()
                 Catch exCMRplati As Exception
-                    MsgBox("Eroare 'valabilitate plăți CMR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCMRplati.Source & vbCrLf & "Mesaj: " & exCMRplati.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'valabilitate plăți CMR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCMRplati.Source & vbCrLf & "Mesaj: " & exCMRplati.Message)
+                    Else
+                        MsgBox("Eroare 'valabilitate plăți CMR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCMRplati.Source & vbCrLf & "Mesaj: " & exCMRplati.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -883,7 +915,11 @@ Partial Public Class frmStatus
                     End While
                     drAAP.Close()
                 Catch exAAF As Exception
-                    MsgBox("Eroare 'Asigurarea de accidente persoane': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exAAF.Source & vbCrLf & "Mesaj: " & exAAF.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'Asigurarea de accidente persoane': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exAAF.Source & vbCrLf & "Mesaj: " & exAAF.Message)
+                    Else
+                        MsgBox("Eroare 'Asigurarea de accidente persoane': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exAAF.Source & vbCrLf & "Mesaj: " & exAAF.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -933,7 +969,11 @@ Partial Public Class frmStatus
                     End While
                     drABC.Close()
                 Catch exABC As Exception
-                    MsgBox("Eroare 'Asigurarea bagaje și călători': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exABC.Source & vbCrLf & "Mesaj: " & exABC.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'Asigurarea bagaje și călători': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exABC.Source & vbCrLf & "Mesaj: " & exABC.Message)
+                    Else
+                        MsgBox("Eroare 'Asigurarea bagaje și călători': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exABC.Source & vbCrLf & "Mesaj: " & exABC.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -983,7 +1023,11 @@ Partial Public Class frmStatus
                     End While
                     drOtherSurances.Close()
                 Catch exOtherSurances As Exception
-                    MsgBox("Eroare 'alte asigurări': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exOtherSurances.Source & vbCrLf & "Mesaj: " & exOtherSurances.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'alte asigurări': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exOtherSurances.Source & vbCrLf & "Mesaj: " & exOtherSurances.Message)
+                    Else
+                        MsgBox("Eroare 'alte asigurări': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exOtherSurances.Source & vbCrLf & "Mesaj: " & exOtherSurances.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1033,7 +1077,11 @@ Partial Public Class frmStatus
                     End While
                     drOtherSurancesPays.Close()
                 Catch exOS As Exception
-                    MsgBox("Eroare 'valabilitate plăți alte polițe de asigurare': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exOS.Source & vbCrLf & "Mesaj: " & exOS.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'valabilitate plăți alte polițe de asigurare': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exOS.Source & vbCrLf & "Mesaj: " & exOS.Message)
+                    Else
+                        MsgBox("Eroare 'valabilitate plăți alte polițe de asigurare': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exOS.Source & vbCrLf & "Mesaj: " & exOS.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1081,7 +1129,11 @@ Partial Public Class frmStatus
                     End While
                     drRovinieta.Close()
                 Catch exRovinieta As Exception
-                    MsgBox("Eroare 'ROVINIETE': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exRovinieta.Source & vbCrLf & "Mesaj: " & exRovinieta.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'ROVINIETE': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exRovinieta.Source & vbCrLf & "Mesaj: " & exRovinieta.Message)
+                    Else
+                        MsgBox("Eroare 'ROVINIETE': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exRovinieta.Source & vbCrLf & "Mesaj: " & exRovinieta.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1165,7 +1217,11 @@ Partial Public Class frmStatus
                     End While
                     dralerta.Close()
                 Catch exAlerte As Exception
-                    MsgBox("Eroare 'alerte': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exAlerte.Source & vbCrLf & "Mesaj: " & exAlerte.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'alerte': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exAlerte.Source & vbCrLf & "Mesaj: " & exAlerte.Message)
+                    Else
+                        MsgBox("Eroare 'alerte': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exAlerte.Source & vbCrLf & "Mesaj: " & exAlerte.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1211,7 +1267,11 @@ Partial Public Class frmStatus
                     End While
                     drITP.Close()
                 Catch exITP As Exception
-                    MsgBox("Eroare 'ITP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exITP.Source & vbCrLf & "Mesaj: " & exITP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'ITP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exITP.Source & vbCrLf & "Mesaj: " & exITP.Message)
+                    Else
+                        MsgBox("Eroare 'ITP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exITP.Source & vbCrLf & "Mesaj: " & exITP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1258,7 +1318,11 @@ Partial Public Class frmStatus
                     End While
                     drITPI.Close()
                 Catch exITPI As Exception
-                    MsgBox("Eroare 'ITPI': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exITPI.Source & vbCrLf & "Mesaj: " & exITPI.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'ITPI': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exITPI.Source & vbCrLf & "Mesaj: " & exITPI.Message)
+                    Else
+                        MsgBox("Eroare 'ITPI': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exITPI.Source & vbCrLf & "Mesaj: " & exITPI.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1304,7 +1368,11 @@ Partial Public Class frmStatus
                     End While
                     drPol.Close()
                 Catch exPol As Exception
-                    MsgBox("Eroare 'Inspecții pentru poluare': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exPol.Source & vbCrLf & "Mesaj: " & exPol.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'Inspecții pentru poluare': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exPol.Source & vbCrLf & "Mesaj: " & exPol.Message)
+                    Else
+                        MsgBox("Eroare 'Inspecții pentru poluare': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exPol.Source & vbCrLf & "Mesaj: " & exPol.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1350,7 +1418,11 @@ Partial Public Class frmStatus
                     End While
                     drADR.Close()
                 Catch exADR As Exception
-                    MsgBox("Eroare 'ADR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exADR.Source & vbCrLf & "Mesaj: " & exADR.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'ADR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exADR.Source & vbCrLf & "Mesaj: " & exADR.Message)
+                    Else
+                        MsgBox("Eroare 'ADR': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exADR.Source & vbCrLf & "Mesaj: " & exADR.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1396,7 +1468,11 @@ Partial Public Class frmStatus
                     End While
                     drATP.Close()
                 Catch exATP As Exception
-                    MsgBox("Eroare 'ATP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exATP.Source & vbCrLf & "Mesaj: " & exATP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'ATP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exATP.Source & vbCrLf & "Mesaj: " & exATP.Message)
+                    Else
+                        MsgBox("Eroare 'ATP': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exATP.Source & vbCrLf & "Mesaj: " & exATP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1445,7 +1521,11 @@ Partial Public Class frmStatus
                     End While
                     drCPS.Close()
                 Catch exCPS As Exception
-                    MsgBox("Eroare 'Clasificări (stele)': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCPS.Source & vbCrLf & "Mesaj: " & exCPS.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'Clasificări (stele)': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCPS.Source & vbCrLf & "Mesaj: " & exCPS.Message)
+                    Else
+                        MsgBox("Eroare 'Clasificări (stele)': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCPS.Source & vbCrLf & "Mesaj: " & exCPS.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1494,7 +1574,11 @@ Partial Public Class frmStatus
                     End While
                     drCPC.Close()
                 Catch exCPC As Exception
-                    MsgBox("Eroare 'Clasificări (categorii)': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCPC.Source & vbCrLf & "Mesaj: " & exCPC.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'Clasificări (categorii)': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCPC.Source & vbCrLf & "Mesaj: " & exCPC.Message)
+                    Else
+                        MsgBox("Eroare 'Clasificări (categorii)': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCPC.Source & vbCrLf & "Mesaj: " & exCPC.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1541,7 +1625,11 @@ Partial Public Class frmStatus
                     End While
                     drRata.Close()
                 Catch exrataex As Exception
-                    MsgBox("Eroare 'RATA': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exrataex.Source & vbCrLf & "Mesaj: " & exrataex.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'RATA': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exrataex.Source & vbCrLf & "Mesaj: " & exrataex.Message)
+                    Else
+                        MsgBox("Eroare 'RATA': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exrataex.Source & vbCrLf & "Mesaj: " & exrataex.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1592,7 +1680,11 @@ Partial Public Class frmStatus
                     End While
                     drCopiiCDPLP.Close()
                 Catch exCopiiCDPLP As Exception
-                    MsgBox("Eroare 'copii conforme': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCopiiCDPLP.Source & vbCrLf & "Mesaj: " & exCopiiCDPLP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'copii conforme': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCopiiCDPLP.Source & vbCrLf & "Mesaj: " & exCopiiCDPLP.Message)
+                    Else
+                        MsgBox("Eroare 'copii conforme': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exCopiiCDPLP.Source & vbCrLf & "Mesaj: " & exCopiiCDPLP.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1640,7 +1732,11 @@ Partial Public Class frmStatus
                     End While
                     drVM.Close()
                 Catch exMetr As Exception
-                    MsgBox("Eroare 'verificări metrologice': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exMetr.Source & vbCrLf & "Mesaj: " & exMetr.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    If bParamStart Then
+                        LogIt("Eroare 'verificări metrologice': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exMetr.Source & vbCrLf & "Mesaj: " & exMetr.Message)
+                    Else
+                        MsgBox("Eroare 'verificări metrologice': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exMetr.Source & vbCrLf & "Mesaj: " & exMetr.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                    End If
                 Finally
                     conNotificari.Close()
                     conNotificari.Dispose()
@@ -1679,7 +1775,11 @@ Partial Public Class frmStatus
                         End While
                         drTransferServ.Close()
                     Catch exTransf1 As Exception
-                        MsgBox("Eroare 'imobilizări service': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exTransf1.Source & vbCrLf & "Mesaj: " & exTransf1.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                        If bParamStart Then
+                            LogIt("Eroare 'imobilizări service': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exTransf1.Source & vbCrLf & "Mesaj: " & exTransf1.Message)
+                        Else
+                            MsgBox("Eroare 'imobilizări service': " & vbCrLf & vbCrLf & VehicleName & vbCrLf & vbCrLf & exTransf1.Source & vbCrLf & "Mesaj: " & exTransf1.Message, MsgBoxStyle.Exclamation, "autoMinder")
+                        End If
                     Finally
                         conNotificari.Close()
                         conNotificari.Dispose()
@@ -1700,11 +1800,17 @@ Partial Public Class frmStatus
         Catch exAuto As Exception
             ' Reached for errors outside the per-section handlers, such as the vehicle reader or
             ' the odometer fallback. The remaining vehicles are not scanned, but those already
-            ' added stay in the tree. This handler always shows a message box.
-            MsgBox("Eroare: " & vbCrLf & vbCrLf & "Sursă: " & exAuto.Source & vbCrLf & "Mesaj: " & exAuto.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            ' added stay in the tree.
+            If bParamStart Then
+                LogIt("Eroare: " & vbCrLf & vbCrLf & "Sursă: " & exAuto.Source & vbCrLf & "Mesaj: " & exAuto.Message)
+            Else
+                MsgBox("Eroare: " & vbCrLf & vbCrLf & "Sursă: " & exAuto.Source & vbCrLf & "Mesaj: " & exAuto.Message, MsgBoxStyle.Exclamation, "autoMinder")
+            End If
         Finally
             conNotificari.Close()
             conNotificari.Dispose()
+            conAutovehicule.Close()
+            conAutovehicule.Dispose()
             cmdNotificari.Dispose()
         End Try
         ' Runs after the Try whether or not it caught an error, so the progress bar and countdown

@@ -12,10 +12,10 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
         On Error Resume Next
         If Not (e.ColumnIndex = 0) Then
         Else
-            If dgvListaNotificari.SelectedCells(e.ColumnIndex).Value = True Then
-                dgvListaNotificari.SelectedCells(e.ColumnIndex).Value = False
+            If dgvListaNotificari.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = True Then
+                dgvListaNotificari.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = False
             Else
-                dgvListaNotificari.SelectedCells(e.ColumnIndex).Value = True
+                dgvListaNotificari.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = True
             End If
         End If
     End Sub
@@ -218,16 +218,18 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
             Catch ex As Exception
                 Me.Cursor = Cursors.Arrow
                 MsgBox("Eroare la expediere:" + vbNewLine + ex.Message + vbNewLine + vbNewLine + "Pas: " + Pas, MsgBoxStyle.Exclamation, "autoMinder")
+            Finally
+                client.Dispose()
             End Try
         Else
-            ' reusit counts sent messages. neReusit counts only rows skipped for a "-" address.
+            ' reusit counts sent messages. neReusit counts rows skipped for a "-" address and rows
+            ' whose message failed.
             Dim reusit As Integer = 0, neReusit As Integer = 0
             Try
                 Me.Cursor = Cursors.WaitCursor
 
-                ' One message per checked row. An exception on any row jumps to the Catch: later
-                ' rows are not attempted and the totals are not shown, but messages already sent
-                ' stay sent.
+                ' One message per checked row. A row whose message fails shows its error and the
+                ' loop goes on with the next row.
                 For i = 0 To dgvListaNotificari.Rows.Count - 1
                     If dgvListaNotificari.Rows(i).Cells(0).Value = True Then
 
@@ -249,48 +251,53 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
 
                         ' "-" is the value the Load handler writes when no address was found for
                         ' the driver. Only that value is skipped here. Any other text goes to
-                        ' MailAddress and can throw.
+                        ' MailAddress, and a malformed one fails this row only.
                         If Not dgvListaNotificari.Rows(i).Cells(3).Value.ToString = "-" Then
-                            ' *** To:
-                            Dim ToAddress As New System.Net.Mail.MailAddress(dgvListaNotificari.Rows(i).Cells(3).Value.ToString, dgvListaNotificari.Rows(i).Cells(2).Value.ToString)
-                            ' Pas is set only after this MailAddress is built. A malformed driver
-                            ' address is therefore reported under the CC or FROM step name.
-                            Pas = "Definire antet e-mail - TO"
-                            message.To.Add(ToAddress)
+                            Try
+                                ' *** To:
+                                Dim ToAddress As New System.Net.Mail.MailAddress(dgvListaNotificari.Rows(i).Cells(3).Value.ToString, dgvListaNotificari.Rows(i).Cells(2).Value.ToString)
+                                ' Pas is set only after this MailAddress is built. A malformed driver
+                                ' address is therefore reported under the CC or FROM step name.
+                                Pas = "Definire antet e-mail - TO"
+                                message.To.Add(ToAddress)
 
-                            ' *** Subject
-                            Pas = "Definire antet e-mail - SUBIECT"
-                            message.Subject = "În atenţia Domnului/Doamnei " & dgvListaNotificari.Rows(i).Cells(2).Value.ToString & ", alerte autoMinder - " & dgvListaNotificari.Rows(i).Cells(1).Value.ToString
+                                ' *** Subject
+                                Pas = "Definire antet e-mail - SUBIECT"
+                                message.Subject = "În atenţia Domnului/Doamnei " & dgvListaNotificari.Rows(i).Cells(2).Value.ToString & ", alerte autoMinder - " & dgvListaNotificari.Rows(i).Cells(1).Value.ToString
 
-                            ' *** Continut e-mail
-                            Dim BodyMail As String
-                            BodyMail = "Stimate Domnule/ Stimată Doamnă, " & vbNewLine & vbNewLine & _
-                            "Următoarele notificări pentru autovehiculul " & dgvListaNotificari.Rows(i).Cells(1).Value.ToString & ", necesită atenția dumneavoastră:" & vbNewLine & _
-                            dgvListaNotificari.Rows(i).Cells(5).Value.ToString & vbNewLine & _
-                            "" & vbNewLine & _
-                            "Vă mulțumesc, " & vbNewLine & _
-                            cbExpeditor_Nume.Text
+                                ' *** Continut e-mail
+                                Dim BodyMail As String
+                                BodyMail = "Stimate Domnule/ Stimată Doamnă, " & vbNewLine & vbNewLine & _
+                                "Următoarele notificări pentru autovehiculul " & dgvListaNotificari.Rows(i).Cells(1).Value.ToString & ", necesită atenția dumneavoastră:" & vbNewLine & _
+                                dgvListaNotificari.Rows(i).Cells(5).Value.ToString & vbNewLine & _
+                                "" & vbNewLine & _
+                                "Vă mulțumesc, " & vbNewLine & _
+                                cbExpeditor_Nume.Text
 
-                            Dim Versiune As Version
-                            Versiune = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
+                                Dim Versiune As Version
+                                Versiune = System.Reflection.Assembly.GetExecutingAssembly().GetName().Version
 
-                            BodyMail = BodyMail & vbNewLine & vbNewLine & _
-                                        "Acest mesaj a fost expediat folosind autoMinder Agent v" & Versiune.Major & "." & Versiune.Minor & "." & Versiune.Build & "." & Versiune.Revision
+                                BodyMail = BodyMail & vbNewLine & vbNewLine & _
+                                            "Acest mesaj a fost expediat folosind autoMinder Agent v" & Versiune.Major & "." & Versiune.Minor & "." & Versiune.Build & "." & Versiune.Revision
 
-                            BodyMail = BodyMail & vbNewLine & _
-                                        "www.fleet-alerts.example"
-                            ' *** /End - Continut e-mail
+                                BodyMail = BodyMail & vbNewLine & _
+                                            "www.fleet-alerts.example"
+                                ' *** /End - Continut e-mail
 
-                            Pas = "Definire antet e-mail - BODY"
-                            message.Body = BodyMail
+                                Pas = "Definire antet e-mail - BODY"
+                                message.Body = BodyMail
 
-                            Pas = "Definire antet e-mail - IsBodyHtml"
-                            message.IsBodyHtml = False
+                                Pas = "Definire antet e-mail - IsBodyHtml"
+                                message.IsBodyHtml = False
 
-                            Pas = "Trimitere e-mail (send)"
-                            client.Send(message)
+                                Pas = "Trimitere e-mail (send)"
+                                client.Send(message)
 
-                            reusit = reusit + 1
+                                reusit = reusit + 1
+                            Catch exRand As Exception
+                                MsgBox("Eroare la expediere:" + vbNewLine + exRand.Message + vbNewLine + vbNewLine + "Pas: " + Pas, MsgBoxStyle.Exclamation, "autoMinder")
+                                neReusit = neReusit + 1
+                            End Try
                         Else
                             ' Each skipped row shows both a balloon and a modal box, so the loop
                             ' waits for the user on every one.
@@ -324,6 +331,8 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
             Catch ex As Exception
                 Me.Cursor = Cursors.Arrow
                 MsgBox("Eroare la expediere:" + vbNewLine + ex.Message + vbNewLine + vbNewLine + "Pas: " + Pas, MsgBoxStyle.Exclamation, "autoMinder")
+            Finally
+                client.Dispose()
             End Try
         End If
 
@@ -489,6 +498,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
     Private Sub cbExpeditor_Nume_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbExpeditor_Nume.SelectedIndexChanged
         ' The items are expected to be DataRowView with an "Email" column, as supplied by the
         ' population helper.
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As System.Data.DataRowView = sender.Items(sender.SelectedIndex)
         cbExpeditor_Email.Text = row.Item("Email").ToString()
     End Sub
@@ -499,6 +509,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
 
     Private Sub cbExpeditor_Email_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbExpeditor_Email.SelectedIndexChanged
         ' The items are expected to be DataRowView with a "NumePrenume" column.
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As System.Data.DataRowView = sender.Items(sender.SelectedIndex)
         cbExpeditor_Nume.Text = row.Item("NumePrenume").ToString()
     End Sub
@@ -508,6 +519,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
         ComboBoxFunctions.cbDrawItemNumeEmail(sender, e)
     End Sub
     Private Sub cbDestinatar_Nume_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbDestinatar_Nume.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As System.Data.DataRowView = sender.Items(sender.SelectedIndex)
         cbDestinatar_Email.Text = row.Item("Email").ToString()
     End Sub
@@ -516,6 +528,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
         ComboBoxFunctions.cbDrawItemEmailNume(sender, e)
     End Sub
     Private Sub cbDestinatar_Email_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbDestinatar_Email.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As System.Data.DataRowView = sender.Items(sender.SelectedIndex)
         cbDestinatar_Nume.Text = row.Item("NumePrenume").ToString()
     End Sub
@@ -526,6 +539,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
         ComboBoxFunctions.cbDrawItemNumeEmail(sender, e)
     End Sub
     Private Sub cbCC_Nume_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbCC_Nume.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As System.Data.DataRowView = sender.Items(sender.SelectedIndex)
         cbCC_Email.Text = row.Item("Email").ToString()
     End Sub
@@ -534,6 +548,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
         ComboBoxFunctions.cbDrawItemEmailNume(sender, e)
     End Sub
     Private Sub cbCC_Email_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbCC_Email.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As System.Data.DataRowView = sender.Items(sender.SelectedIndex)
         cbCC_Nume.Text = row.Item("NumePrenume").ToString()
     End Sub

@@ -12,10 +12,10 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     Private Sub dgvNotificariUtilaje_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvNotificariUtilaje.CellContentClick
         On Error Resume Next
         If e.ColumnIndex <> 0 Then Exit Sub
-        If dgvNotificariUtilaje.SelectedCells(e.ColumnIndex).Value = True Then
-            dgvNotificariUtilaje.SelectedCells(e.ColumnIndex).Value = False
+        If dgvNotificariUtilaje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = True Then
+            dgvNotificariUtilaje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = False
         Else
-            dgvNotificariUtilaje.SelectedCells(e.ColumnIndex).Value = True
+            dgvNotificariUtilaje.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = True
         End If
     End Sub
 
@@ -143,6 +143,8 @@ Public Class frmTrimiteNotificariEMail_Utilaje
         Catch ex As Exception
             Me.Cursor = Cursors.Arrow
             MsgBox("Eroare la expediere:" & vbCrLf & ex.Message & vbCrLf & vbCrLf & "Pas: " & Pas, MsgBoxStyle.Exclamation, "autoMinder")
+        Finally
+            sm.Dispose()
         End Try
     End Sub
 
@@ -260,6 +262,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     End Sub
 
     Private Sub cbExpeditor_Nume_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbExpeditor_Nume.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As DataRowView = sender.Items(sender.SelectedIndex)
         cbExpeditor_Email.Text = row.Item("Email").ToString
     End Sub
@@ -269,6 +272,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     End Sub
 
     Private Sub cbExpeditor_Email_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbExpeditor_Email.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As DataRowView = sender.Items(sender.SelectedIndex)
         cbExpeditor_Nume.Text = row.Item("NumePrenume").ToString
     End Sub
@@ -278,6 +282,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     End Sub
 
     Private Sub cbDestinatar_Nume_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbDestinatar_Nume.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As DataRowView = sender.Items(sender.SelectedIndex)
         cbDestinatar_Email.Text = row.Item("Email").ToString
     End Sub
@@ -287,6 +292,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     End Sub
 
     Private Sub cbDestinatar_Email_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbDestinatar_Email.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As DataRowView = sender.Items(sender.SelectedIndex)
         cbDestinatar_Nume.Text = row.Item("NumePrenume").ToString
     End Sub
@@ -296,6 +302,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     End Sub
 
     Private Sub cbCC_Nume_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbCC_Nume.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As DataRowView = sender.Items(sender.SelectedIndex)
         cbCC_Email.Text = row.Item("Email").ToString
     End Sub
@@ -305,6 +312,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
     End Sub
 
     Private Sub cbCC_Email_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbCC_Email.SelectedIndexChanged
+        If sender.SelectedIndex = -1 Then Exit Sub
         Dim row As DataRowView = sender.Items(sender.SelectedIndex)
         cbCC_Nume.Text = row.Item("NumePrenume").ToString
     End Sub

@@ -140,7 +140,7 @@ Public Class EmailTests
                        Program.frmStatus.TabControl1.SelectedIndex = 1
                        Program.frmStatus.Button4.PerformClick()
                    End Sub)
-            Assert.Equal("Mesajul a fost expediat cu succes!", Ui.Messages.Single())
+            Assert.Equal({"Mesajul a fost expediat cu succes!"}, Ui.Messages)
             Dim message As String = Mail.Text(smtp.Messages().Single())
             Assert.Matches("(?m)^To: .*<sef@example.com>", message)
             Assert.Contains("Utilaj seria: CAT-320", message)
