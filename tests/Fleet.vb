@@ -28,6 +28,13 @@ Public Module Fleet
         db.Exec("INSERT INTO RemorciDetalii VALUES (1, 1, 0, @p0, @p1, 10, NULL, NULL, NULL, 10, 'RAR', @p0, @p2, 10, 'Allianz', 'R-1', @p0, @p2, 10)", Day(-2000), Day(-1), Day(200))
     End Sub
 
+    ''' <summary>Renault (active) with an RCA expired 5 days ago, whose driver's address is mistyped.</summary>
+    Public Sub VehicleWithMistypedDriverAddress(db As SqlServerStandIn)
+        Vehicle(db, 3, "Activ", "B-03-CCC", "Renault", "Master", "Dan Pop")
+        Employee(db, 3, "Activ", "Cluj", "Dan Pop", Day(100), "dan.example.com")
+        db.Exec("INSERT INTO Asigurari_RCA VALUES (3, 3, 'Allianz', @p0, @p1, 10, 'RCA-3', 0)", Day(-370), Day(-5))
+    End Sub
+
     Public Sub Vehicle(db As SqlServerStandIn, id As Integer, status As String, plate As String, make As String, model As String, driver As String)
         db.Exec("INSERT INTO MainTable VALUES (@p0, @p1, @p2, @p3, @p4, 100000, 0, 10000, 0, NULL, 0, 0, NULL, NULL, 0, @p5)", id, status, plate, make, model, driver)
     End Sub

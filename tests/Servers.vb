@@ -88,6 +88,14 @@ Public Class SqlServerStandIn
         End Using
     End Sub
 
+    ''' <summary>The established TCP connections to this server's port, from /proc/net/tcp and tcp6.</summary>
+    Public Function OpenConnections() As Integer
+        Dim remote As String = ":" & Port.ToString("X4")
+        Return {"/proc/net/tcp", "/proc/net/tcp6"}.SelectMany(Function(f) File.ReadAllLines(f).Skip(1)) _
+                   .Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)) _
+                   .Count(Function(c) c(2).EndsWith(remote) AndAlso c(3) = "01")
+    End Function
+
     Public Function Scalar(sql As String) As Object
         Using cn As New SqlConnection(ConnectionString)
             cn.Open()

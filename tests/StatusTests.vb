@@ -32,6 +32,9 @@ Public Class StatusTests
                        Assert.Contains("• Autovehicule: 1 / 2" & vbCrLf & "• Utilaje: 1 / 1" & vbCrLf & "• Angajați: 1 / 3" & vbCrLf & "• Licențe: 0 / 1" & vbCrLf & "• Contracte: 1 / 0" & vbCrLf & "• Remorci: 1 / 0", f.NotifyIcon1.BalloonTipText)
                    End Sub)
             Assert.Empty(Ui.Messages)
+            ' Every connection the check-up opened was closed: none is left once the pool lets go.
+            SqlClient.SqlConnection.ClearAllPools()
+            Assert.Equal(0, db.OpenConnections())
         End Using
     End Sub
 
