@@ -21,7 +21,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
     End Sub
 
     ''' <summary>
-    ''' Pas always holds the name of the step in progress. Both Catch blocks show it, so a failure
+    ''' Pas always holds the name of the step in progress. Every Catch block shows it, so a failure
     ''' message names the step where sending stopped.
     ''' </summary>
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
