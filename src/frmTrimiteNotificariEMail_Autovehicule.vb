@@ -111,6 +111,8 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
 
         ' *** /End - Serverul SMTP si conexiunea
 
+        Dim message As System.Net.Mail.MailMessage = Nothing
+
         If chkTrimiteNotificariDestinatar.Checked Then
             ' The recipient fields are checked only in this mode, and only after the SMTP settings
             ' have passed.
@@ -118,6 +120,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 MsgBox("Introduceţi numele destinatarului!", MsgBoxStyle.Exclamation, "autoMinder")
                 cbDestinatar_Nume.Focus()
                 General.FlashComboBox(cbDestinatar_Nume)
+                client.Dispose()
                 Exit Sub
             End If
 
@@ -125,6 +128,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 MsgBox("Introduceţi adresa de e-mail a destinatarului!", MsgBoxStyle.Exclamation, "autoMinder")
                 cbDestinatar_Email.Focus()
                 General.FlashComboBox(cbDestinatar_Email)
+                client.Dispose()
                 Exit Sub
             End If
 
@@ -159,7 +163,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 ' *** /End - Continut e-mail
                 Pas = "Definire obiect e-mail nou"
 
-                Dim message As New System.Net.Mail.MailMessage
+                message = New System.Net.Mail.MailMessage
 
 
                 ' ***  From/ In atentia
@@ -204,9 +208,6 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 Pas = "Trimitere e-mail (send)"
                 client.Send(message)
 
-                Pas = "Distrugere obiect e-mail"
-                message.Dispose()
-
                 Me.Cursor = Cursors.Arrow
 
                 MsgBox("Mesajul a fost expediat cu succes!", MsgBoxStyle.Information, "autoMinder")
@@ -219,6 +220,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 Me.Cursor = Cursors.Arrow
                 MsgBox("Eroare la expediere:" + vbNewLine + ex.Message + vbNewLine + vbNewLine + "Pas: " + Pas, MsgBoxStyle.Exclamation, "autoMinder")
             Finally
+                If message IsNot Nothing Then message.Dispose()
                 client.Dispose()
             End Try
         Else
@@ -235,7 +237,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
 
 
                         Pas = "Definire obiect e-mail nou"
-                        Dim message As New System.Net.Mail.MailMessage
+                        message = New System.Net.Mail.MailMessage
 
 
                         ' ***  From/ In atentia
@@ -332,6 +334,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 Me.Cursor = Cursors.Arrow
                 MsgBox("Eroare la expediere:" + vbNewLine + ex.Message + vbNewLine + vbNewLine + "Pas: " + Pas, MsgBoxStyle.Exclamation, "autoMinder")
             Finally
+                If message IsNot Nothing Then message.Dispose()
                 client.Dispose()
             End Try
         End If

@@ -86,15 +86,18 @@ Public Class frmTrimiteNotificariEMail_Utilaje
             MsgBox("Introduceţi numele destinatarului!", MsgBoxStyle.Exclamation, "autoMinder")
             cbDestinatar_Nume.Focus()
             FlashComboBox(cbDestinatar_Nume)
+            sm.Dispose()
             Exit Sub
         End If
         If cbDestinatar_Email.Text = "" Then
             MsgBox("Introduceţi adresa de e-mail a destinatarului!", MsgBoxStyle.Exclamation, "autoMinder")
             cbDestinatar_Email.Focus()
             FlashComboBox(cbDestinatar_Email)
+            sm.Dispose()
             Exit Sub
         End If
 
+        Dim m As MailMessage = Nothing
         Try
             Me.Cursor = Cursors.WaitCursor
             Dim Mesaj As String = "Stimate Domnule/ Stimată Doamnă, " & vbCrLf & vbCrLf & "Următoarele notificări din autoMinder necesită atenția dumneavoastră:"
@@ -106,7 +109,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
             Mesaj += vbCrLf & vbCrLf & "Vă mulțumesc, " & vbCrLf & cbExpeditor_Nume.Text
 
             Pas = "Definire obiect e-mail nou"
-            Dim m As New MailMessage
+            m = New MailMessage
 
             Pas = "Definire antet e-mail - FROM"
             m.From = New MailAddress(cbExpeditor_Email.Text, cbExpeditor_Nume.Text)
@@ -134,8 +137,6 @@ Public Class frmTrimiteNotificariEMail_Utilaje
 
             Pas = "Trimitere e-mail (send)"
             sm.Send(m)
-            Pas = "Distrugere obiect e-mail"
-            m.Dispose()
 
             Me.Cursor = Cursors.Arrow
             MsgBox("Mesajul a fost expediat cu succes!", MsgBoxStyle.Information, "autoMinder")
@@ -144,6 +145,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
             Me.Cursor = Cursors.Arrow
             MsgBox("Eroare la expediere:" & vbCrLf & ex.Message & vbCrLf & vbCrLf & "Pas: " & Pas, MsgBoxStyle.Exclamation, "autoMinder")
         Finally
+            If m IsNot Nothing Then m.Dispose()
             sm.Dispose()
         End Try
     End Sub
