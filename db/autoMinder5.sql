@@ -361,7 +361,7 @@ CREATE TABLE Istoric_Transferuri (
 GO
 
 -- ---------------------------------------------------------------------------
--- Machinery (frmStatus.6.vb DoCheckUp_Utilaje, frmStatus.7.vb, e-mail list)
+-- Machinery (frmStatus.CheckUpUtilaje.vb, frmStatus.MailUtilaje.vb, e-mail list)
 -- ---------------------------------------------------------------------------
 
 CREATE TABLE Utilaje (
@@ -448,7 +448,7 @@ CREATE TABLE Utilaje_AsigurariValabilitatePlati (
 GO
 
 -- ---------------------------------------------------------------------------
--- Employees (frmStatus.4.vb DoCheckUp_Angajati; NumePrenume/Email for e-mail)
+-- Employees (frmStatus.CheckUpAngajati.vb; NumePrenume/Email for e-mail)
 -- ---------------------------------------------------------------------------
 
 CREATE TABLE Angajati_ListaAngajati (
@@ -537,7 +537,7 @@ CREATE TABLE Angajati_ListaAngajatiDetalii (
 GO
 
 -- ---------------------------------------------------------------------------
--- Licences, contracts, trailers (frmStatus.2.vb)
+-- Licences, contracts, trailers (frmStatus.CheckUpLicenteContracteRemorci.vb)
 -- ---------------------------------------------------------------------------
 
 CREATE TABLE Administrare_Licente (
@@ -595,7 +595,7 @@ CREATE TABLE RemorciDetalii (
 GO
 
 -- ---------------------------------------------------------------------------
--- Employee procedures for users other than "Administrator" (frmStatus.4.vb).
+-- Employee procedures for users other than "Administrator" (frmStatus.CheckUpAngajati.vb).
 -- @list is a comma-separated list of locations (Locatia); empty means all.
 -- Same columns, same order, as the inline queries beside the calls.
 -- ---------------------------------------------------------------------------

@@ -1,4 +1,0 @@
-Partial Class frmStatus
-    Inherits System.Windows.Forms.Form
-
-End Class
