@@ -116,8 +116,9 @@ Public Module General
     End Enum
 
     ''' <summary>
-    ''' Returns 1 when Date1 is later, 2 when Date1 is earlier and 0 when the dates are equal. An
-    ''' earlier date gives 2, not -1, so the result cannot be used as the sign of a comparison.
+    ''' Returns Later (1) when Date1 is later, Passed (2) when Date1 is earlier and Equal (0) when the
+    ''' dates are equal. An earlier date gives 2, not -1, so the result cannot be used as the sign of
+    ''' a comparison.
     ''' </summary>
     Function compareDates(Date1 As Date, Date2 As Date) As Integer
         'date1 = data mai mare = 1
@@ -125,13 +126,13 @@ Public Module General
         'date1 = data egala = 0
         Select Case Date1
             Case Is > Date2
-                compareDates = 1
+                compareDates = DateCompareType.Later
                 Exit Function
             Case Is < Date2
-                compareDates = 2
+                compareDates = DateCompareType.Passed
                 Exit Function
             Case Else
-                compareDates = 0
+                compareDates = DateCompareType.Equal
         End Select
 
     End Function

@@ -98,8 +98,8 @@ Partial Public Class frmStatus
                     ' CDate throws on a null expiry date. At this level, before the inner Try,
                     ' that exception goes to the outer Catch and stops the whole listing.
                     dCurrentDate = CDate(oDataExpirarii)
-                    ' A result of 2 from compareDates is what every block treats as expired.
-                    If compareDates(dCurrentDate, Today) = 2 Then
+                    ' A Passed result from compareDates is what every block treats as expired.
+                    If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                         bAlertFound = True
                         ' The key is category plus employee ID. The next line finds the node again
                         ' by that key to colour it.
@@ -120,8 +120,8 @@ Partial Public Class frmStatus
                                 ' The date passed to compareDates is the expiry moved back by the
                                 ' notice plus one more day. With an expiry on the 20th and a
                                 ' notice of 10, the 9th is tested. The warning appears once that
-                                ' date gets the same result 2 that marks an expired document.
-                                If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                ' date gets the same Passed result that marks an expired document.
+                                If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                     bAlertFound = True
                                     ' This is the number of whole days from today to the expiry
                                     ' date. An expiry on the 20th seen on the 12th shows 8. Any
@@ -157,7 +157,7 @@ Partial Public Class frmStatus
                     Dim oPC_Categoria As Object = drAM.Item("PC_Categoria")
                     Dim oNotificareInAvans As Object = drAM.Item("PC_NotificareInAvans")
                     dCurrentDate = CDate(oDataExpirarii)
-                    If compareDates(dCurrentDate, Today) = 2 Then
+                    If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                         bAlertFound = True
                         Node.Nodes.Add("permis_depasit" & oIDAngajat.ToString, "Permisul de conducere seria " & oPC_Seria.ToString & ", categoria " & oPC_Categoria.ToString & ", eliberat la data de " & Format(oDataEliberarii, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 6, 6)
                         Node.Nodes("permis_depasit" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -166,7 +166,7 @@ Partial Public Class frmStatus
                         If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                             If oNotificareInAvans.ToString <> "0" Then
                                 Dim dSoon As Date = dCurrentDate
-                                If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                     bAlertFound = True
                                     Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                     Node.Nodes.Add("permis_notificare" & oIDAngajat.ToString, "Permisul de conducere seria " & oPC_Seria.ToString & ", categoria " & oPC_Categoria.ToString & ", eliberat la data de " & Format(oDataEliberarii, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 6, 6)
@@ -234,7 +234,7 @@ Partial Public Class frmStatus
                             ' From here on, a null date or notice is caught by the inner Catch,
                             ' not the outer one.
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("analize_depasite" & oIDAngajat.ToString, "Analizele medicale efectuate în localitatea " & oLocalitatea.ToString & ", în cadrul unității sanitare " & oUnitateaSanitara.ToString & " cu certificatul medical nr. " + oNrCertMedical.ToString & ", pe data de " + Format(oDataEfectuarii, "dd.MM.yyyy") + ", au expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 10, 10)
                                 Node.Nodes("analize_depasite" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -243,7 +243,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("analize_notificare" & oIDAngajat.ToString, "Analizele medicale efectuate în localitatea " & oLocalitatea.ToString & ", în cadrul unității sanitare " & oUnitateaSanitara.ToString & " cu certificatul medical nr. " + oNrCertMedical.ToString & ", pe data de " + Format(oDataEfectuarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 10, 10)
@@ -264,7 +264,7 @@ Partial Public Class frmStatus
                             Dim oLocalitatea As Object = drAMDetalii.Item("EP_Localitatea")
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("EP_NotificareaInAvans")
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("examen_depasit" & oIDAngajat.ToString, "Examenul psihologic efectuat în localitatea " & oLocalitatea.ToString & ", în cadrul unității sanitare " & oUnitateaSanitara.ToString & " cu certificatul medical nr. " + oNrCertMedical.ToString & ", pe data de " + Format(oDataEfectuarii, "dd.MM.yyyy") + ", a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 10, 10)
                                 Node.Nodes("examen_depasit" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -273,7 +273,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("examen_notificare" & oIDAngajat.ToString, "Examenul psihologic efectuat în localitatea " & oLocalitatea.ToString & ", în cadrul unității sanitare " & oUnitateaSanitara.ToString & " cu certificatul medical nr. " + oNrCertMedical.ToString & ", pe data de " + Format(oDataEfectuarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 10, 10)
@@ -294,7 +294,7 @@ Partial Public Class frmStatus
                             Dim oLocalitatea As Object = drAMDetalii.Item("ATA_Localitatea")
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("ATA_NotificareaInAvans")
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("atestatTA_expirat" & oIDAngajat.ToString, "Atestatul transport agabaritic eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 8, 8)
                                 Node.Nodes("atestatTA_expirat" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -303,7 +303,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("atestatTA_notificare" & oIDAngajat.ToString, "Atestatul transport agabaritic eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
@@ -325,7 +325,7 @@ Partial Public Class frmStatus
                             ' With a planned date on the 20th and a notice of 7, the warning test
                             ' uses the 12th.
                             dCurrentDate = CDate(oDataPlanificata)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("instructaj_depasit" & oIDAngajat.ToString, "Instructajul periodic efectuat ultima dată pe " & Format(oDataUltimaInstructaj, "dd.MM.yyyy") & ", planificat la data de " & Format(oDataPlanificata, "dd.MM.yyyy") & " a fost depășit!", 6, 6)
                                 Node.Nodes("instructaj_depasit" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -334,7 +334,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("instructaj_notificare" & oIDAngajat.ToString, "Instructajul periodic efectuat ultima dată pe " & Format(oDataUltimaInstructaj, "dd.MM.yyyy") & ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 6, 6)
@@ -352,7 +352,7 @@ Partial Public Class frmStatus
                             Dim oDataExpirarii As Object = drAMDetalii.Item("CJ_ValabilPanaLa")
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("CJ_NotificareInAvans")
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("cazier_depasit" & oIDAngajat.ToString, "Cazierul juridic a expirat la data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 6, 6)
                                 Node.Nodes("cazier_depasit" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -361,7 +361,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("cazier_notificare" & oIDAngajat.ToString, "Valabilitatea cazierului juridic se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 6, 6)
@@ -382,7 +382,7 @@ Partial Public Class frmStatus
                             Dim oLocalitatea As Object = drAMDetalii.Item("ADR_Localitatea")
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("ADR_NotificareaInAvans")
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("certificatADR_expirat" & oIDAngajat.ToString, "Certificatul ADR eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrCertificat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 8, 8)
                                 Node.Nodes("certificatADR_expirat" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -391,7 +391,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("certificatADR_notificare" & oIDAngajat.ToString, "Certificatul ADR eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrCertificat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
@@ -412,7 +412,7 @@ Partial Public Class frmStatus
                             Dim oLocalitatea As Object = drAMDetalii.Item("AP_Localitatea")
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("AP_NotificareaInAvans")
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("atestat_expirat" & oIDAngajat.ToString, "Atestatul profesional eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 8, 8)
                                 Node.Nodes("atestat_expirat" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -421,7 +421,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("atestat_notificare" & oIDAngajat.ToString, "Atestatul profesional eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
@@ -441,7 +441,7 @@ Partial Public Class frmStatus
                             Dim oEliberatDe As Object = drAMDetalii.Item("ATP_EliberatDe")
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("ATP_NotificareaInAvans")
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("atestatTP_expirat" & oIDAngajat.ToString, "Atestatul transport persoane eliberat de " & oEliberatDe.ToString & ", cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 8, 8)
                                 Node.Nodes("atestatTP_expirat" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -450,7 +450,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("atestatTP_notificare" & oIDAngajat.ToString, "Atestatul transport persoane eliberat de " & oEliberatDe.ToString & ", cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
@@ -471,7 +471,7 @@ Partial Public Class frmStatus
                             Dim oNotificareInAvans As Object = drAMDetalii.Item("CES_NotificareaInAvans")
                             ' The expired case uses icon 10. The notice case below uses icon 8.
                             dCurrentDate = CDate(oDataExpirarii)
-                            If compareDates(dCurrentDate, Today) = 2 Then
+                            If compareDates(dCurrentDate, Today) = DateCompareType.Passed Then
                                 bAlertFound = True
                                 Node.Nodes.Add("CES_expirat" & oIDAngajat.ToString, "Cardul european de sănătate nr. " & oNrCard.ToString & ", emis de" & oEliberatDe.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", a expirat pe data de " & Format(oDataExpirarii, "dd.MM.yyyy") & "!", 10, 10)
                                 Node.Nodes("CES_expirat" & oIDAngajat.ToString).ForeColor = Color.Red
@@ -480,7 +480,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
                                         Dim dSoon As Date = dCurrentDate
-                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = 2 Then
+                                        If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
                                             Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
                                             Node.Nodes.Add("CES_notificare" & oIDAngajat.ToString, "Cardul european de sănătate nr. " & oNrCard.ToString & ", emis de" & oEliberatDe.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)

@@ -130,10 +130,10 @@ Partial Public Class frmStatus
                                         ' 5000 the service is neither overdue nor in the window.
                                         If nIndex > (CInt(nReviziePlanificataLa) - CInt(nNotificareInAvansOre)) And nIndex < CInt(nReviziePlanificataLa) Then
                                             If CBool(s_RevizieDataChk) Then
-                                                ' A compareDates result of 2 selects the overdue
+                                                ' A compareDates result of Passed selects the overdue
                                                 ' branch. The same value selects the warning branch
                                                 ' when the shifted start date is compared.
-                                                If compareDates(CDate(dReviziePlanificataPe), Today) = 2 Then
+                                                If compareDates(CDate(dReviziePlanificataPe), Today) = DateCompareType.Passed Then
                                                     tnUtilaj.Nodes.Add("revizie_expirata_data" & nUtilajRevizieID.ToString, "Data la care a fost planificată revizia (" & Format(dReviziePlanificataPe, "dd.MM.yyyy") & ") a fost depăşită!", 0, 0)
                                                     tnUtilaj.Nodes("revizie_expirata_data" & nUtilajRevizieID.ToString).ForeColor = System.Drawing.Color.Red
                                                 Else
@@ -144,7 +144,7 @@ Partial Public Class frmStatus
                                                         ' NotificareInAvansZile = 10, the date compared
                                                         ' against today is 09.06. The same shift is used in
                                                         ' every date-based warning below.
-                                                        If compareDates(CDate(dReviziePlanificataPe).AddDays(-1 * CInt(nNotificareInAvansZile) - 1), Today) = 2 Then
+                                                        If compareDates(CDate(dReviziePlanificataPe).AddDays(-1 * CInt(nNotificareInAvansZile) - 1), Today) = DateCompareType.Passed Then
                                                             ' With the "only exceeded" checkbox ticked, orange
                                                             ' warning nodes are suppressed. Red overdue nodes
                                                             ' are added regardless of the checkbox.
@@ -193,14 +193,14 @@ Partial Public Class frmStatus
                                             ' nIndex equal to the planned hours and nIndex below
                                             ' the window.
                                             If CBool(s_RevizieDataChk) Then
-                                                If compareDates(CDate(dReviziePlanificataPe), Today) = 2 Then
+                                                If compareDates(CDate(dReviziePlanificataPe), Today) = DateCompareType.Passed Then
                                                     tnUtilaj.Nodes.Add("revizie_expirata_data" & nUtilajRevizieID.ToString, "Data la care a fost planificată revizia (" & Format(dReviziePlanificataPe, "dd.MM.yyyy") & ") a fost depăşită!", 0, 0)
                                                     tnUtilaj.Nodes("revizie_expirata_data" & nUtilajRevizieID.ToString).ForeColor = System.Drawing.Color.Red
                                                 Else
                                                     'Verific notificare pe data(zile)
                                                     If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                                         If nNotificareInAvansZile.ToString <> "0" Then
-                                                            If compareDates(CDate(dReviziePlanificataPe).AddDays(-1 * CInt(nNotificareInAvansZile) - 1), Today) = 2 Then
+                                                            If compareDates(CDate(dReviziePlanificataPe).AddDays(-1 * CInt(nNotificareInAvansZile) - 1), Today) = DateCompareType.Passed Then
                                                                 Dim tspLimitaZile As TimeSpan
                                                                 tspLimitaZile = CDate(dReviziePlanificataPe).Subtract(Today)
                                                                 tnUtilaj.Nodes.Add("revizie_notificare_data" & nUtilajRevizieID.ToString, "Revizie planificată pe " & Format(dReviziePlanificataPe, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & tspLimitaZile.Days.ToString & " zile până expiră!", 0, 0)
@@ -217,14 +217,14 @@ Partial Public Class frmStatus
                                 ' With the hour check off, only the planned date decides whether a
                                 ' node is added.
                                 If CBool(s_RevizieDataChk) Then
-                                    If compareDates(CDate(dReviziePlanificataPe), Today) = 2 Then
+                                    If compareDates(CDate(dReviziePlanificataPe), Today) = DateCompareType.Passed Then
                                         tnUtilaj.Nodes.Add("revizie_expirata_data" & nUtilajRevizieID.ToString, "Data la care a fost planificată revizia (" & Format(dReviziePlanificataPe, "dd.MM.yyyy") & ") a fost depăşită!", 0, 0)
                                         tnUtilaj.Nodes("revizie_expirata_data" & nUtilajRevizieID.ToString).ForeColor = System.Drawing.Color.Red
                                     Else
                                         'Verific notificare pe data(zile)
                                         If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                             If nNotificareInAvansZile.ToString <> "0" Then
-                                                If compareDates(CDate(dReviziePlanificataPe).AddDays(-1 * CInt(nNotificareInAvansZile) - 1), Today) = 2 Then
+                                                If compareDates(CDate(dReviziePlanificataPe).AddDays(-1 * CInt(nNotificareInAvansZile) - 1), Today) = DateCompareType.Passed Then
                                                     Dim tspLimitaZile As TimeSpan
                                                     tspLimitaZile = CDate(dReviziePlanificataPe).Subtract(Today)
                                                     tnUtilaj.Nodes.Add("revizie_notificare_data" & nUtilajRevizieID.ToString, "Revizie planificată pe " & Format(dReviziePlanificataPe, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & tspLimitaZile.Days.ToString & " zile până expiră!", 0, 0)
@@ -281,7 +281,7 @@ Partial Public Class frmStatus
                         ' Executed ISCIR authorisations are skipped entirely.
                         If Not CBool(bExecutat) Then
                             'Data la care a fost planificată autorizarea ISCIR a fost depăşită!
-                            If compareDates(dData, Today) = 2 Then
+                            If compareDates(dData, Today) = DateCompareType.Passed Then
                                 tnUtilaj.Nodes.Add("ISCIR_depasit" & nISCIR_ID.ToString, "Data la care a fost planificată autorizarea ISCIR (" & Format(dDataPlanificare, "dd.MM.yyyy") & ") a fost depăşită!", 2, 2)
                                 tnUtilaj.Nodes("ISCIR_depasit" & nISCIR_ID.ToString).ForeColor = System.Drawing.Color.Red
                             Else
@@ -291,7 +291,7 @@ Partial Public Class frmStatus
                                         ' The planned date itself is the expiry date used for the
                                         ' days-left count.
                                         Dim dDataExpirare = dData
-                                        If compareDates(dData.AddDays(-1 * CInt(nNotificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dData.AddDays(-1 * CInt(nNotificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim tspLimitaZile As TimeSpan
                                             tspLimitaZile = dDataExpirare.Subtract(Today)
                                             tnUtilaj.Nodes.Add("ISCIR_notificare" & nISCIR_ID.ToString, "Autorizarea ISCIR planificată pe data de " & Format(dDataPlanificare, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & tspLimitaZile.Days.ToString & " zile!", 2, 2)
@@ -338,7 +338,7 @@ Partial Public Class frmStatus
                         ' Metrology checks already marked as executed are skipped.
                         If Not CBool(bVerificareExecutata) Then
                             'Verificarea metrologică a echipamentului ... planificată pe data de ... a fost depăşită!
-                            If compareDates(dData, Today) = 2 Then
+                            If compareDates(dData, Today) = DateCompareType.Passed Then
                                 tnUtilaj.Nodes.Add("VM_depasita" & nVerificareMetrologicaID.ToString, "Data la care a fost planificată verificarea metrologică (" & Format(dVerificarePlanificataPe, "dd.MM.yyyy") & ") a echipamentului '" & s_Echipament.ToString & "' a fost depăşită!", 4, 4)
                                 tnUtilaj.Nodes("VM_depasita" & nVerificareMetrologicaID.ToString).ForeColor = System.Drawing.Color.Red
                             Else
@@ -346,7 +346,7 @@ Partial Public Class frmStatus
                                 If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                     If nNotificareInAvans.ToString <> "0" Then
                                         Dim dDataExpirare = dData
-                                        If compareDates(dData.AddDays(-1 * CInt(nNotificareInAvans.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dData.AddDays(-1 * CInt(nNotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             ' The days left are counted from today to the planned
                                             ' date, not to the shifted start of the window.
                                             Dim tspLimitaZile As TimeSpan
@@ -404,7 +404,7 @@ Partial Public Class frmStatus
                             'Verific dacă alerta funcţionează în funcţie de zile
                             If CBool(s_InFunctieDeData) Then
                                 Dim dData As Date = d_Data
-                                If compareDates(dData, Today) = 2 Then
+                                If compareDates(dData, Today) = DateCompareType.Passed Then
                                     '... a expirat pe data de ...!
                                     tnUtilaj.Nodes.Add("alerta_depasita_zile" & nAlertaID.ToString, "Alerta '" & s_Descriere.ToString & "',  a expirat pe data de " & Format(d_Data, "dd.MM.yyyy") & "!", 5, 5)
                                     tnUtilaj.Nodes("alerta_depasita_zile" & nAlertaID.ToString).ForeColor = System.Drawing.Color.Red
@@ -413,7 +413,7 @@ Partial Public Class frmStatus
                                     If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                         If s_NotificareInAvansZile.ToString <> "0" Then
                                             Dim dDataExpirare = dData
-                                            If compareDates(dData.AddDays(-1 * CInt(s_NotificareInAvansZile.ToString) - 1), Today) = 2 Then
+                                            If compareDates(dData.AddDays(-1 * CInt(s_NotificareInAvansZile.ToString) - 1), Today) = DateCompareType.Passed Then
                                                 Dim tspLimitaZile As TimeSpan
                                                 tspLimitaZile = dDataExpirare.Subtract(Today)
                                                 tnUtilaj.Nodes.Add("alerta_notificare_zile" & nAlertaID.ToString, "Alerta '" & s_Descriere.ToString & "',  va expira pe data de " & Format(d_Data, "dd.MM.yyyy") & "! Mai sunt " & tspLimitaZile.Days.ToString & " zile până la termen!", 5, 5)
@@ -489,7 +489,7 @@ Partial Public Class frmStatus
                         Dim dData As Date = d_DataExpirarii
                         ' Only policies whose Status converts to False are checked.
                         If Not CBool(aStatus) Then
-                            If compareDates(dData, Today) = 2 Then
+                            If compareDates(dData, Today) = DateCompareType.Passed Then
                                 'Polița de asigurări ... - numărul ..., încheiată cu ... la data de ..., a expirat pe data de ...!
                                 tnUtilaj.Nodes.Add("politaAlteAsigurari_depasita" & nAsigurareID.ToString, "Polița de asigurări '" & s_Denumire.ToString & "' - numărul " & nNrPolita.ToString & ", încheiată cu '" & s_Asigurator.ToString & "' la data de " & Format(d_ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(d_DataExpirarii, "dd.MM.yyyy") & "!", 6, 6)
                                 tnUtilaj.Nodes("politaAlteAsigurari_depasita" & nAsigurareID.ToString).ForeColor = System.Drawing.Color.Red
@@ -499,7 +499,7 @@ Partial Public Class frmStatus
                                         Dim dDataExpirare = dData
                                         ' With DataExpirarii on 30.09 and an advance of 14 days,
                                         ' the date compared against today is 15.09.
-                                        If compareDates(dData.AddDays(-1 * CInt(nNotificareInAvans.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dData.AddDays(-1 * CInt(nNotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim tspLimitaZile As TimeSpan
                                             tspLimitaZile = dDataExpirare.Subtract(Today)
                                             'Polița de asigurări ... - numărul ..., încheiată cu ... la data de ..., va expira pe data de ...! Mai sunt ... zile până expiră!
@@ -550,7 +550,7 @@ Partial Public Class frmStatus
                         Dim dData As Date = d_ValabilPanaLa
                         ' Payment records whose AlertaInactiva converts to True are skipped.
                         If Not CBool(s_AlertaInactiva) Then
-                            If compareDates(dData, Today) = 2 Then
+                            If compareDates(dData, Today) = DateCompareType.Passed Then
                                 'Plata aferentă poliței de asigurări numărul ..., încheiată cu ... valabila de la data de ... până la data de ..., a expirat pe data de ...!
                                 tnUtilaj.Nodes.Add("plata_politaAlteAsigurari_depasita" & nValabilitatePlata_ID.ToString, "Plata aferentă poliței de asigurări numărul " & s_NumarPolita.ToString & ", încheiată cu '" & s_Asigurator.ToString & "' valabila de la data de " & Format(d_ValabilDeLa, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(d_ValabilPanaLa, "dd.MM.yyyy") & "!", 6, 6)
                                 tnUtilaj.Nodes("plata_politaAlteAsigurari_depasita" & nValabilitatePlata_ID.ToString).ForeColor = System.Drawing.Color.Red
@@ -560,7 +560,7 @@ Partial Public Class frmStatus
                                         Dim dDataExpirare = dData
                                         ' With ValabilPanaLa on 31.03 and an advance of 7 days,
                                         ' the date compared against today is 23.03.
-                                        If compareDates(dData.AddDays(-1 * CInt(s_NotificareInAvans.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dData.AddDays(-1 * CInt(s_NotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim tspLimitaZile As TimeSpan
                                             tspLimitaZile = dDataExpirare.Subtract(Today)
                                             'Plata aferentă poliței de asigurări numărul .., încheiată cu ... valabila de la data de ... până la data de ..., va expira pe data de ...! Mai sunt ... pana expira plata!

@@ -110,9 +110,9 @@ Partial Public Class frmStatus
                         CertInmatr = drAutovehicule.Item("DataExpirareCertificatInmatriculare")
                         dw = CertInmatr
                         ' compareDates is given the deadline and today. Throughout this method a
-                        ' result of 2 is the overdue branch, and any other result falls through to
+                        ' result of Passed is the overdue branch, and any other result falls through to
                         ' the notice-window test.
-                        If compareDates(dw, Today) = 2 Then
+                        If compareDates(dw, Today) = DateCompareType.Passed Then
                             ' The arguments are key, text, image index and selected image index.
                             ' The next line looks the node up by the same key to colour it.
                             ' Nodes.Item(key) returns the first match, so keys must not repeat
@@ -134,10 +134,10 @@ Partial Public Class frmStatus
                                     ' The window starts N + 1 days before the deadline, since -1 *
                                     ' N - 1 is -(N + 1). With an expiry on 20.03 and 10 days'
                                     ' notice, the date passed to compareDates is 09.03. The
-                                    ' warning is added when compareDates returns 2 for that date
+                                    ' warning is added when compareDates returns Passed for that date
                                     ' against today, the same result that marks a deadline as
                                     ' passed.
-                                    If compareDates(dw.AddDays(-1 * CInt(CertInmatrNotif.ToString) - 1), Today) = 2 Then
+                                    If compareDates(dw.AddDays(-1 * CInt(CertInmatrNotif.ToString) - 1), Today) = DateCompareType.Passed Then
                                         ' Whole days left, with Today taken at midnight. A
                                         ' deadline of 20.03 seen on 14.03 gives 6. Any time of day
                                         ' on the deadline is dropped by .Days, so 20.03 15:00
@@ -182,7 +182,7 @@ Partial Public Class frmStatus
                             ExpCC = drAutovehicule.Item("DataExpirareCardCarburant")
                             ' Only the expiry date is tested. The key uses MainID, so each vehicle
                             ' gets at most one fuel card alert.
-                            If compareDates(ExpCC, Today) = 2 Then
+                            If compareDates(ExpCC, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("card_carb_depasita" & MainID.ToString, "Cardul de carburant cu numărul '" & NumarCC & "' a expirat pe data de " & Format(ExpCC, "dd.MM.yyyy") & "!", 8, 8)
                                 nodeAuto.Nodes.Item("card_carb_depasita" & MainID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -192,7 +192,7 @@ Partial Public Class frmStatus
                                         Dim dateNtfy As DateTime = ExpCC
                                         ' Same window as the certificate: a 30-day notice on a
                                         ' card expiring 31.12 tests the date 30.11.
-                                        If compareDates(ExpCC.AddDays(-1 * CInt(NotifCC.ToString) - 1), Today) = 2 Then
+                                        If compareDates(ExpCC.AddDays(-1 * CInt(NotifCC.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength1 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("card_carb_notificare" & MainID.ToString, "Cardul de carburant cu numărul '" & NumarCC & "' va expira pe data de " & Format(ExpCC, "dd.MM.yyyy") & "! Mai sunt " & WarningLength1.Days.ToString & " zile până expiră!", 8, 8)
                                             nodeAuto.Nodes.Item("card_carb_notificare" & MainID.ToString).ForeColor = Color.DarkOrange
@@ -271,7 +271,7 @@ Partial Public Class frmStatus
                                                 Dim ntfyDate As Date = RevizieData
                                                 ' An overdue planned date is shown in red even
                                                 ' though the km are still inside their window.
-                                                If compareDates(ntfyDate, Today) = 2 Then
+                                                If compareDates(ntfyDate, Today) = DateCompareType.Passed Then
                                                     nodeAuto.Nodes.Add("revizie_expirata_data" & RevizieID.ToString, "Data la care a fost planificată revizia (" & Format(RevizieData, "dd.MM.yyyy") & ") a fost depăşită!", 0, 0)
                                                     nodeAuto.Nodes.Item("revizie_expirata_data" & RevizieID.ToString).ForeColor = Color.Red
                                                     nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -280,7 +280,7 @@ Partial Public Class frmStatus
                                                         ' With a day notice of 0, the km warning is used
                                                         ' instead of a date warning.
                                                         If RevizieNtfy_Zile.ToString <> "0" Then
-                                                            If compareDates(ntfyDate.AddDays(-1 * CInt(RevizieNtfy_Zile) - 1), Today) = 2 Then
+                                                            If compareDates(ntfyDate.AddDays(-1 * CInt(RevizieNtfy_Zile) - 1), Today) = DateCompareType.Passed Then
                                                                 ' WarningLength is reassigned before each use, so no
                                                                 ' value carries over from one record to the next.
                                                                 WarningLength = ntfyDate.Subtract(Today)
@@ -318,14 +318,14 @@ Partial Public Class frmStatus
                                             ' warning is added here.
                                             If RevizieDataChk Then
                                                 Dim ntfyDate As Date = RevizieData
-                                                If compareDates(ntfyDate, Today) = 2 Then
+                                                If compareDates(ntfyDate, Today) = DateCompareType.Passed Then
                                                     nodeAuto.Nodes.Add("revizie_expirata_data" & RevizieID.ToString, "Data la care a fost planificată revizia (" & Format(RevizieData, "dd.MM.yyyy") & ") a fost depăşită!", 0, 0)
                                                     nodeAuto.Nodes.Item("revizie_expirata_data" & RevizieID.ToString).ForeColor = Color.Red
                                                     nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
                                                 Else
                                                     If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                                         If RevizieNtfy_Zile.ToString <> "0" Then
-                                                            If compareDates(ntfyDate.AddDays(-1 * CInt(RevizieNtfy_Zile) - 1), Today) = 2 Then
+                                                            If compareDates(ntfyDate.AddDays(-1 * CInt(RevizieNtfy_Zile) - 1), Today) = DateCompareType.Passed Then
                                                                 WarningLength = ntfyDate.Subtract(Today)
                                                                 nodeAuto.Nodes.Add("revizie_notificare_data" & RevizieID.ToString, "Revizie planificată pe " & Format(RevizieData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength.Days.ToString & " zile până expiră!", 0, 0)
                                                                 nodeAuto.Nodes.Item("revizie_notificare_data" & RevizieID.ToString).ForeColor = Color.DarkOrange
@@ -343,14 +343,14 @@ Partial Public Class frmStatus
                                 ' 1 day window as the other sections.
                                 If RevizieDataChk Then
                                     Dim ntfyDate As Date = RevizieData
-                                    If compareDates(ntfyDate, Today) = 2 Then
+                                    If compareDates(ntfyDate, Today) = DateCompareType.Passed Then
                                         nodeAuto.Nodes.Add("revizie_expirata_data" & RevizieID.ToString, "Data la care a fost planificată revizia (" & Format(RevizieData, "dd.MM.yyyy") & ") a fost depăşită!", 0, 0)
                                         nodeAuto.Nodes.Item("revizie_expirata_data" & RevizieID.ToString).ForeColor = Color.Red
                                         nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
                                     Else
                                         If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                             If RevizieNtfy_Zile.ToString <> "0" Then
-                                                If compareDates(ntfyDate.AddDays(-1 * CInt(RevizieNtfy_Zile) - 1), Today) = 2 Then
+                                                If compareDates(ntfyDate.AddDays(-1 * CInt(RevizieNtfy_Zile) - 1), Today) = DateCompareType.Passed Then
                                                     WarningLength = ntfyDate.Subtract(Today)
                                                     nodeAuto.Nodes.Add("revizie_notificare_data" & RevizieID.ToString, "Revizie planificată pe " & Format(RevizieData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength.Days.ToString & " zile până expiră!", 0, 0)
                                                     nodeAuto.Nodes.Item("revizie_notificare_data" & RevizieID.ToString).ForeColor = Color.DarkOrange
@@ -401,7 +401,7 @@ Partial Public Class frmStatus
                             ' dw is shared by all sections. Each one assigns it before use, so no
                             ' section reads a date left behind by another.
                             dw = DataInlocuireAnvelopa
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("alertare_inlocuire_anvelopa_depasit" & anvID.ToString, "Data înlocuirii anvelopei (" & Format(DataInlocuireAnvelopa, "dd.MM.yyyy") & ") cu seria '" & anvSerie.ToString & "' a fost depășită!", 43, 43)
                                 nodeAuto.Nodes.Item("alertare_inlocuire_anvelopa_depasit" & anvID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -412,7 +412,7 @@ Partial Public Class frmStatus
                                     ' throws and ends this section for the vehicle.
                                     If NotificareInlocuireAnvelopa.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(NotificareInlocuireAnvelopa.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(NotificareInlocuireAnvelopa.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength1 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("alertare_inlocuire_anvelopa_notificare" & anvID.ToString, "Data înlocuirii anvelopei (" & Format(DataInlocuireAnvelopa, "dd.MM.yyyy") & ") cu seria '" & anvSerie.ToString & "' se află în perioada de notificare! Au mai rămas " & WarningLength1.Days.ToString & " zile!", 43, 43)
                                             nodeAuto.Nodes.Item("alertare_inlocuire_anvelopa_notificare" & anvID.ToString).ForeColor = Color.DarkOrange
@@ -459,7 +459,7 @@ Partial Public Class frmStatus
                         dw = ImpozitData
                         ' A NULL in Platit throws at CBool.
                         If Not CBool(pltImpozit) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("impozit_depasita" & ImpID.ToString, "Data plății impozitului (" & Format(ImpozitData, "dd.MM.yyyy") & ") către '" & Catre.ToString & "' a fost depășită!", 7, 7)
                                 nodeAuto.Nodes.Item("impozit_depasita" & ImpID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -467,7 +467,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NotificareInAvansImpozit.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansImpozit.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansImpozit.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength3 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("impozit_notificare" & ImpID.ToString, "Data plății impozitului (" & Format(ImpozitData, "dd.MM.yyyy") & ") către '" & Catre.ToString & "' se află în perioada de notificare! Mai sunt " & WarningLength3.Days.ToString & " zile până la termen!", 7, 7)
                                             nodeAuto.Nodes.Item("impozit_notificare" & ImpID.ToString).ForeColor = Color.DarkOrange
@@ -511,7 +511,7 @@ Partial Public Class frmStatus
                         Dim serieDDP As Object = drDDP.Item("Serie")
                         'Alertă DataControlDDP - DDPID; 
                         dw = DataControlDDP
-                        If compareDates(dw, Today) = 2 Then
+                        If compareDates(dw, Today) = DateCompareType.Passed Then
                             nodeAuto.Nodes.Add("controlDDP_depasit" & DDPID.ToString, "Dispozitivul de plată furnizat de '" & FurnizorDDP.ToString & "', tip '" & TipDDP.ToString & "', seria '" & serieDDP.ToString & "' a depășit data de control (" & Format(DataControlDDP, "dd.MM.yyyy") & ")!", 33, 33)
                             nodeAuto.Nodes.Item("controlDDP_depasit" & DDPID.ToString).ForeColor = Color.Red
                             nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -519,7 +519,7 @@ Partial Public Class frmStatus
                             If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                 If ntfwDDP.ToString <> "0" Then
                                     Dim dateNtfy As DateTime = dw
-                                    If compareDates(dw.AddDays(-1 * CInt(ntfwDDP.ToString) - 1), Today) = 2 Then
+                                    If compareDates(dw.AddDays(-1 * CInt(ntfwDDP.ToString) - 1), Today) = DateCompareType.Passed Then
                                         Dim WarningLength4 As TimeSpan = dateNtfy.Subtract(Today)
                                         nodeAuto.Nodes.Add("controlDDP_notificare" & DDPID.ToString, "Dispozitivul de plată furnizat de '" & FurnizorDDP.ToString & "', tip '" & TipDDP.ToString & "', seria '" & serieDDP.ToString & "',  trebuie controlat pe data de " & Format(DataControlDDP, "dd.MM.yyyy") & "! Mai sunt " & WarningLength4.Days.ToString & " zile până expiră!", 33, 33)
                                         nodeAuto.Nodes.Item("controlDDP_notificare" & DDPID.ToString).ForeColor = Color.DarkOrange
@@ -569,7 +569,7 @@ Partial Public Class frmStatus
                         ' This test comes before the overdue check, so an inactive card never
                         ' appears, even after it has expired.
                         If Not CBool(MDP_Inactiv) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("MDP_depasit" & MDPID.ToString, "Mijlocul de plată de tip '" & MDP_Tip.ToString & "', cu numărul " & MDP_Numar.ToString & ", furnizat de '" & MDP_Furnizor.ToString & "' valabil din " & Format(MDP_ValabilDin, "dd.MM.yyyy") & ", a expirat pe data de " & Format(MDP_DataExpirare, "dd.MM.yyyy") & "!", 34, 34)
                                 nodeAuto.Nodes.Item("MDP_depasit" & MDPID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -577,7 +577,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If MDP_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(MDP_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(MDP_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength5 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("MDP_notificare" & MDPID.ToString, "Mijlocul de plată de tip '" & MDP_Tip.ToString & "', cu numărul " & MDP_Numar.ToString & ", furnizat de '" & MDP_Furnizor.ToString & "' valabil din " & Format(MDP_ValabilDin, "dd.MM.yyyy") & ", va expira pe data de " & Format(MDP_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength5.Days.ToString & " zile până expiră!", 34, 34)
                                             nodeAuto.Nodes.Item("MDP_notificare" & MDPID.ToString).ForeColor = Color.DarkOrange
@@ -624,7 +624,7 @@ Partial Public Class frmStatus
 
                         dw = CASCO_DataExpirare
                         If Not CBool(CASCO_Inactiv) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("politaCASCO_depasita" & CASCO_ID.ToString, "Polița de asigurări 'CASCO' - numărul " & CASCO_NrPolita.ToString & ", încheiată cu '" & CASCO_Asigurator.ToString & "' la data de " & Format(CASCO_ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(CASCO_DataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("politaCASCO_depasita" & CASCO_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -632,7 +632,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CASCO_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(CASCO_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(CASCO_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength6 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaCASCO_notificare" & CASCO_ID.ToString, "Polița de asigurări 'CASCO' - numărul " & CASCO_NrPolita.ToString & ", încheiată cu '" & CASCO_Asigurator.ToString & "' la data de " & Format(CASCO_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CASCO_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength6.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaCASCO_notificare" & CASCO_ID.ToString).ForeColor = Color.DarkOrange
@@ -678,7 +678,7 @@ Partial Public Class frmStatus
 
                         dw = PayCASCO_ValPana
                         If Not CBool(PayCASCO_Inactiv) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("plata_politaCASCO_depasita" & PayCASCO_Id.ToString, "Plata aferentă poliței de asigurări 'CASCO' - numărul " & PayCASCO_NrPolita.ToString & ", încheiată cu '" & PayCASCO_Asigurator.ToString & "' valabila de la data de " & Format(PayCASCO_ValDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(PayCASCO_ValPana, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("plata_politaCASCO_depasita" & PayCASCO_Id.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -686,7 +686,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If PayCASCO_ntfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(PayCASCO_ntfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(PayCASCO_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength7 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("plata_politaCASCO_notificare" & PayCASCO_Id.ToString, "Plata aferentă poliței de asigurări 'CASCO' - numărul " & PayCASCO_NrPolita.ToString & ", încheiată cu '" & PayCASCO_Asigurator.ToString & "' valabila de la data de " & Format(PayCASCO_ValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(PayCASCO_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength7.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("plata_politaCASCO_notificare" & PayCASCO_Id.ToString).ForeColor = Color.DarkOrange
@@ -732,7 +732,7 @@ Partial Public Class frmStatus
 
                         dw = RCA_DataExpirare
                         If Not CBool(RCA_Status) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("politaRCA_depasita" & RCA_ID.ToString, "Polița de asigurări 'RCA' - numărul " & RCA_NrPolita.ToString & ", încheiată cu '" & RCA_Asigurator.ToString & "' la data de " & Format(RCA_ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(RCA_DataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("politaRCA_depasita" & RCA_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -740,7 +740,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If RCA_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(RCA_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(RCA_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength8 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaRCA_notificare" & RCA_ID.ToString, "Polița de asigurări 'RCA' - numărul " & RCA_NrPolita.ToString & ", încheiată cu '" & RCA_Asigurator.ToString & "' la data de " & Format(RCA_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(RCA_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength8.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaRCA_notificare" & RCA_ID.ToString).ForeColor = Color.DarkOrange
@@ -786,7 +786,7 @@ Partial Public Class frmStatus
 
                         dw = CMR_DataExpirare
                         If Not CBool(CMR_Status) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("politaCMR_depasita" & CMR_ID.ToString, "Polița de asigurări 'CMR' - numărul " & CMR_NrPolita.ToString & ", încheiată cu '" & CMR_Asigurator.ToString & "' la data de " & Format(CMR_ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(CMR_DataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("politaCMR_depasita" & CMR_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -794,7 +794,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CMR_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(CMR_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(CMR_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength9 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaCMR_notificare" & CMR_ID.ToString, "Polița de asigurări 'CMR' - numărul " & CMR_NrPolita.ToString & ", încheiată cu '" & CMR_Asigurator.ToString & "' la data de " & Format(CMR_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CMR_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength9.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaCMR_notificare" & CMR_ID.ToString).ForeColor = Color.DarkOrange
@@ -840,7 +840,7 @@ Partial Public Class frmStatus
 
                         dw = PayCMR_ValPana
                         If Not CBool(PayCMR_Inactiv) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("plata_politaCMR_depasita" & PayCMR_Id.ToString, "Plata aferentă poliței de asigurări 'CMR' - numărul " & PayCMR_NrPolita.ToString & ", încheiată cu '" & PayCMR_Asigurator.ToString & "' valabila de la data de " & Format(PayCMR_ValDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(PayCMR_ValPana, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("plata_politaCMR_depasita" & PayCMR_Id.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -848,7 +848,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If PayCMR_ntfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(PayCMR_ntfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(PayCMR_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength10 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("plata_politaCMR_notificare" & PayCMR_Id.ToString, "Plata aferentă poliței de asigurări 'CMR' - numărul " & PayCMR_NrPolita.ToString & ", încheiată cu '" & PayCMR_Asigurator.ToString & "' valabila de la data de " & Format(PayCMR_ValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(PayCMR_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength10.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("plata_politaCMR_notificare" & PayCMR_Id.ToString).ForeColor = Color.DarkOrange
@@ -894,7 +894,7 @@ Partial Public Class frmStatus
 
                         dw = AAP_DataExpirare
                         If Not CBool(AAP_Status) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("politaAAP_depasita" & AAP_ID.ToString, "Polița de asigurări accidente persoane - numărul " & AAP_NrPolita.ToString & ", încheiată cu '" & AAP_Asigurator.ToString & "' la data de " & Format(AAP_ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(AAP_DataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("politaAAP_depasita" & AAP_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -902,7 +902,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If AAP_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(AAP_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(AAP_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength11 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaAAP_notificare" & AAP_ID.ToString, "Polița de asigurări accidente persoane - numărul " & AAP_NrPolita.ToString & ", încheiată cu '" & AAP_Asigurator.ToString & "' la data de " & Format(AAP_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(AAP_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength11.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaAAP_notificare" & AAP_ID.ToString).ForeColor = Color.DarkOrange
@@ -948,7 +948,7 @@ Partial Public Class frmStatus
 
                         dw = ABC_DataExpirare
                         If Not CBool(ABC_Status) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("politaABC_depasita" & ABC_ID.ToString, "Polița de asigurări bagaje și călători - numărul " & ABC_NrPolita.ToString & ", încheiată cu '" & ABC_Asigurator.ToString & "' la data de " & Format(ABC_ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(ABC_DataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("politaABC_depasita" & ABC_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -956,7 +956,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ABC_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(ABC_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(ABC_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength12 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaABC_notificare" & ABC_ID.ToString, "Polița de asigurări bagaje și călători - numărul " & ABC_NrPolita.ToString & ", încheiată cu '" & ABC_Asigurator.ToString & "' la data de " & Format(ABC_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(ABC_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength12.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaABC_notificare" & ABC_ID.ToString).ForeColor = Color.DarkOrange
@@ -1002,7 +1002,7 @@ Partial Public Class frmStatus
 
                         dw = DataExpirare
                         If Not CBool(Status) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("politaAlteAsigurari_depasita" & ID.ToString, "Polița de asigurări '" & Denumire.ToString & "' - numărul " & NrPolita.ToString & ", încheiată cu '" & Asigurator.ToString & "' la data de " & Format(ValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(DataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("politaAlteAsigurari_depasita" & ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1010,7 +1010,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength13 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaAlteAsigurari_notificare" & ID.ToString, "Polița de asigurări '" & Denumire.ToString & "' - numărul " & NrPolita.ToString & ", încheiată cu '" & Asigurator.ToString & "' la data de " & Format(ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength13.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaAlteAsigurari_notificare" & ID.ToString).ForeColor = Color.DarkOrange
@@ -1056,7 +1056,7 @@ Partial Public Class frmStatus
 
                         dw = PayOtherSurancesValPana
                         If Not CBool(PayOtherSurancesInactive) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("plata_politaAlteAsigurari_depasita" & PayOtherSurancesId.ToString, "Plata aferentă poliței de asigurări numărul " & PayOtherSurancesNrPolita.ToString & ", încheiată cu '" & PayOtherSurancesAsigurator.ToString & "' valabila de la data de " & Format(PayOtherSurancesValDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(PayOtherSurancesValPana, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("plata_politaAlteAsigurari_depasita" & PayOtherSurancesId.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1064,7 +1064,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If PayOtherSurancesNtfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(PayOtherSurancesNtfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(PayOtherSurancesNtfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength14 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("plata_politaAlteAsigurari_notificare" & PayOtherSurancesId.ToString, "Plata aferentă poliței de asigurări numărul " & PayOtherSurancesNrPolita.ToString & ", încheiată cu '" & PayOtherSurancesAsigurator.ToString & "' valabila de la data de " & Format(PayOtherSurancesValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(PayOtherSurancesValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength14.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("plata_politaAlteAsigurari_notificare" & PayOtherSurancesId.ToString).ForeColor = Color.DarkOrange
@@ -1108,7 +1108,7 @@ Partial Public Class frmStatus
 
                         dw = RovinDataExpirare
                         If Not CBool(RovinStatus) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("rovinieta_depasita" & RovinId.ToString, "Rovinieta valabilă de la data de " & Format(RovinValabilDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(RovinDataExpirare, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("rovinieta_depasita" & RovinId.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1116,7 +1116,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If RovinNotificareInAvans.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(RovinNotificareInAvans.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(RovinNotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength18 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("rovinieta_notificare" & RovinId.ToString, "Rovinieta valabilă de la data de " & Format(RovinValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(RovinDataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength18.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("rovinieta_notificare" & RovinId.ToString).ForeColor = Color.DarkOrange
@@ -1169,7 +1169,7 @@ Partial Public Class frmStatus
                                 ' The dated part uses the same overdue test and N + 1 day window
                                 ' as the other sections.
                                 dw = AlertaData
-                                If compareDates(dw, Today) = 2 Then
+                                If compareDates(dw, Today) = DateCompareType.Passed Then
                                     nodeAuto.Nodes.Add("alerta_depasita_zile" & AlertaID.ToString, "Alerta '" & Descriere.ToString & "',  a expirat pe data de " & Format(AlertaData, "dd.MM.yyyy") & "!", 27, 27)
                                     nodeAuto.Nodes.Item("alerta_depasita_zile" & AlertaID.ToString).ForeColor = Color.Red
                                     nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1179,7 +1179,7 @@ Partial Public Class frmStatus
                                         ' dated part.
                                         If NotificareInAvansZile.ToString <> "0" Then
                                             Dim dateNtfy As DateTime = dw
-                                            If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansZile.ToString) - 1), Today) = 2 Then
+                                            If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansZile.ToString) - 1), Today) = DateCompareType.Passed Then
                                                 Dim WarningLength15 As TimeSpan = dateNtfy.Subtract(Today)
                                                 nodeAuto.Nodes.Add("alerta_notificare_zile" & AlertaID.ToString, "Alerta '" & Descriere.ToString & "',  va expira pe data de " & Format(AlertaData, "dd.MM.yyyy") & "! Mai sunt " & WarningLength15.Days.ToString & " zile până la termen!", 27, 27)
                                                 nodeAuto.Nodes.Item("alerta_notificare_zile" & AlertaID.ToString).ForeColor = Color.DarkOrange
@@ -1246,7 +1246,7 @@ Partial Public Class frmStatus
                         Dim ITPExecutat As Object = drITP.Item("ITPExecutat")
                         dw = ITPData
                         If Not CBool(ITPExecutat) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("itp_depasit" & ITPID.ToString, "Data la care a fost planificat ITP-ul (" & Format(ITPData, "dd.MM.yyyy") & ") a fost depăşită!", 12, 12)
                                 nodeAuto.Nodes.Item("itp_depasit" & ITPID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1254,7 +1254,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ITPNtfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(ITPNtfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(ITPNtfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength19 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("itp_notificare" & ITPID.ToString, "ITP-ul planificat pe data de " & Format(ITPData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength19.Days.ToString & " zile!", 12, 12)
                                             nodeAuto.Nodes.Item("itp_notificare" & ITPID.ToString).ForeColor = Color.DarkOrange
@@ -1297,7 +1297,7 @@ Partial Public Class frmStatus
                         Dim ITPIExecutat As Object = drITPI.Item("ITPIExecutat")
                         dw = ITPIData
                         If Not CBool(ITPIExecutat) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("ITPI_depasit" & ITPIID.ToString, "Data la care a fost planificat ITPI-ul (" & Format(ITPIData, "dd.MM.yyyy") & ") a fost depăşită!", 28, 28)
                                 nodeAuto.Nodes.Item("ITPI_depasit" & ITPIID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1305,7 +1305,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ITPINtfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(ITPINtfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(ITPINtfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength20 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("ITPI_notificare" & ITPIID.ToString, "ITPI-ul planificat pe data de " & Format(ITPIData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength20.Days.ToString & " zile!", 28, 28)
                                             nodeAuto.Nodes.Item("ITPI_notificare" & ITPIID.ToString).ForeColor = Color.DarkOrange
@@ -1347,7 +1347,7 @@ Partial Public Class frmStatus
                         Dim IppExecutat As Object = drPol.Item("Executat")
                         dw = IppData
                         If Not CBool(IppExecutat) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("IPP_depasit" & IppID.ToString, "Data la care a fost planificată inspecția pentru poluare (" & Format(IppData, "dd.MM.yyyy") & ") a fost depăşită!", 30, 30)
                                 nodeAuto.Nodes.Item("IPP_depasit" & IppID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1355,7 +1355,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If IppNtfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(IppNtfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(IppNtfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength21 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("IPP_notificare" & IppID.ToString, "Inspecția pentru poluare planificată pe data de " & Format(IppData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength21.Days.ToString & " zile!", 30, 30)
                                             nodeAuto.Nodes.Item("IPP_notificare" & IppID.ToString).ForeColor = Color.DarkOrange
@@ -1397,7 +1397,7 @@ Partial Public Class frmStatus
                         Dim ADR_Executat As Object = drADR.Item("Executat")
                         dw = ADR_DataPlanificare
                         If Not CBool(ADR_Executat) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("ADR_depasit" & ADR_ID.ToString, "Data la care a fost planificată agreerea ADR (" & Format(ADR_DataPlanificare, "dd.MM.yyyy") & ") a fost depăşită!", 32, 32)
                                 nodeAuto.Nodes.Item("ADR_depasit" & ADR_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1405,7 +1405,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ADR_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(ADR_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(ADR_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength22 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("ADR_notificare" & ADR_ID.ToString, "Agreerea ADR planificată pe data de " & Format(ADR_DataPlanificare, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength22.Days.ToString & " zile!", 32, 32)
                                             nodeAuto.Nodes.Item("ADR_notificare" & ADR_ID.ToString).ForeColor = Color.DarkOrange
@@ -1447,7 +1447,7 @@ Partial Public Class frmStatus
                         Dim ATP_Executat As Object = drATP.Item("Executat")
                         dw = ATP_DataPlanificare
                         If Not CBool(ATP_Executat) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("ATP_depasit" & ATP_ID.ToString, "Data la care a fost planificată agreerea ATP (" & Format(ATP_DataPlanificare, "dd.MM.yyyy") & ") a fost depăşită!", 31, 31)
                                 nodeAuto.Nodes.Item("ATP_depasit" & ATP_ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1455,7 +1455,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ATP_Notificare.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(ATP_Notificare.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(ATP_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength23 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("ATP_notificare" & ATP_ID.ToString, "Agreerea ATP planificată pe data de " & Format(ATP_DataPlanificare, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength23.Days.ToString & " zile!", 31, 31)
                                             nodeAuto.Nodes.Item("ATP_notificare" & ATP_ID.ToString).ForeColor = Color.DarkOrange
@@ -1500,7 +1500,7 @@ Partial Public Class frmStatus
                         Dim CertCPS_Inactiv As Object = drCPS.Item("Status")
                         dw = CertCPS_ValPana
                         If Not CBool(CertCPS_Inactiv) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("certificatCS_depasita" & CertCPS_Id.ToString, "Certificatul de clasificare pe stele - numărul " & CertCPS_Nr.ToString & ", încheiat la data de " & Format(CertCPS_ValDin, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(CertCPS_ValPana, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("certificatCS_depasita" & CertCPS_Id.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1508,7 +1508,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CertCPS_ntfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(CertCPS_ntfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(CertCPS_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength24 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("certificatCS_notificare" & CertCPS_Id.ToString, "Certificatul de clasificare pe stele - numărul " & CertCPS_Nr.ToString & ", încheiat la data de " & Format(CertCPS_ValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CertCPS_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength24.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("certificatCS_notificare" & CertCPS_Id.ToString).ForeColor = Color.DarkOrange
@@ -1553,7 +1553,7 @@ Partial Public Class frmStatus
                         Dim CertCPC_Inactiv As Object = drCPC.Item("Status")
                         dw = CertCPC_ValPana
                         If Not CBool(CertCPC_Inactiv) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("certificatCat_depasita" & CertCPC_Id.ToString, "Certificatul de clasificare pe categorii - numărul " & CertCPC_Nr.ToString & ", încheiat la data de " & Format(CertCPC_DataEliberarii, "dd.MM.yyyy") & ",  a expirat pe data de " & Format(CertCPC_ValPana, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("certificatCat_depasita" & CertCPC_Id.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1561,7 +1561,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CertCPC_ntfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(CertCPC_ntfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(CertCPC_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength25 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("certificatCat_notificare" & CertCPC_Id.ToString, "Certificatul de clasificare pe categorii - numărul " & CertCPC_Nr.ToString & ", încheiat la data de " & Format(CertCPC_DataEliberarii, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CertCPC_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength25.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("certificatCat_notificare" & CertCPC_Id.ToString).ForeColor = Color.DarkOrange
@@ -1604,7 +1604,7 @@ Partial Public Class frmStatus
                         Dim RataPlatita As Object = drRata.Item("RataPlatita")
                         dw = Plata
                         If Not CBool(RataPlatita) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("rata_depasit" & RataID.ToString, "Data la care a fost planificată plata ratei (" & Format(Plata, "dd.MM.yyyy") & ") a fost depăşită!", 19, 19)
                                 nodeAuto.Nodes.Item("rata_depasit" & RataID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1612,7 +1612,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NotificareInAvansRata.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansRata.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansRata.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("rata_notificare" & RataID.ToString, "Plata ratei planificată pe data de " & Format(Plata, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength.Days.ToString & " zile!", 19, 19)
                                             nodeAuto.Nodes.Item("rata_notificare" & RataID.ToString).ForeColor = Color.DarkOrange
@@ -1659,7 +1659,7 @@ Partial Public Class frmStatus
                         Dim CopieConformaReinnoita As Object = drCopiiCDPLP.Item("LicentaReinnoita")
                         dw = ValPanaCopiiCDPLP
                         If Not CBool(CopieConformaReinnoita) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("copie_conforma_depasita" & CopieConformaID.ToString, "Copia conformă seria " & CopieConformaSeria.ToString & " numărul " & CopieConformaNr.ToString & ", pentru '" & TipCopieConformaL.ToString & "',  a expirat pe data de " & Format(ValPanaCopiiCDPLP, "dd.MM.yyyy") & "!", 7, 7)
                                 nodeAuto.Nodes.Item("copie_conforma_depasita" & CopieConformaID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1667,7 +1667,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NtfyCopiiCDPLP.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(NtfyCopiiCDPLP.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(NtfyCopiiCDPLP.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength27 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("copie_conforma_notificare" & CopieConformaID.ToString, "Copia conformă seria " & CopieConformaSeria.ToString & " numărul " & CopieConformaNr.ToString & ", pentru '" & TipCopieConformaL.ToString & "',  va expira pe data de " & Format(ValPanaCopiiCDPLP, "dd.MM.yyyy") & "! Mai sunt " & WarningLength27.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("copie_conforma_notificare" & CopieConformaID.ToString).ForeColor = Color.DarkOrange
@@ -1711,7 +1711,7 @@ Partial Public Class frmStatus
                         Dim VM_Executat As Object = drVM.Item("VerificareExecutata")
                         dw = VM_Planificat
                         If Not CBool(VM_Executat) Then
-                            If compareDates(dw, Today) = 2 Then
+                            If compareDates(dw, Today) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("VM_depasita" & VM_Id.ToString, "Data la care a fost planificată verificarea metrologică (" & Format(VM_Planificat, "dd.MM.yyyy") & ") a echipamentului '" & VM_Echipament.ToString & "' a fost depăşită!", 25, 25)
                                 nodeAuto.Nodes.Item("VM_depasita" & VM_Id.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
@@ -1719,7 +1719,7 @@ Partial Public Class frmStatus
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If VM_Ntfy.ToString <> "0" Then
                                         Dim dateNtfy As DateTime = dw
-                                        If compareDates(dw.AddDays(-1 * CInt(VM_Ntfy.ToString) - 1), Today) = 2 Then
+                                        If compareDates(dw.AddDays(-1 * CInt(VM_Ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim WarningLength28 As TimeSpan = dateNtfy.Subtract(Today)
                                             nodeAuto.Nodes.Add("VM_notificare" & VM_Id.ToString, "Verificarea metrologică a echipamentului '" & VM_Echipament.ToString & "' planificată pe data de " & Format(VM_Planificat, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength28.Days.ToString & " zile!", 25, 25)
                                             nodeAuto.Nodes.Item("VM_notificare" & VM_Id.ToString).ForeColor = Color.DarkOrange
@@ -1766,7 +1766,7 @@ Partial Public Class frmStatus
                             ' plus 10 gives 11.03. Unlike the other checks, this one compares with
                             ' Now, time of day included. NrZileImobilizare goes through CDbl, so
                             ' fractional days shift the end by hours. A NULL in either column throws.
-                            If compareDates(CDate(DataTransfer).AddDays(CDbl(zile)), Now) = 2 Then
+                            If compareDates(CDate(DataTransfer).AddDays(CDbl(zile)), Now) = DateCompareType.Passed Then
                                 nodeAuto.Nodes.Add("imobilizare_depasita" & ID.ToString, "Perioada de imobilizare în service a fost depăşită!", 27, 27)
                                 nodeAuto.Nodes.Item("imobilizare_depasita" & ID.ToString).ForeColor = Color.Red
                                 nAuto_AlerteExpirate = nAuto_AlerteExpirate + 1
