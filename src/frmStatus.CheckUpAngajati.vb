@@ -116,7 +116,6 @@ Partial Public Class frmStatus
                             ' A null notice becomes an empty string, passes this test, and then
                             ' makes CInt throw.
                             If oNotificareInAvans.ToString <> "0" Then
-                                Dim dSoon As Date = dCurrentDate
                                 ' The date passed to compareDates is the expiry moved back by the
                                 ' notice plus one more day. With an expiry on the 20th and a
                                 ' notice of 10, the 9th is tested. The warning appears once that
@@ -126,7 +125,7 @@ Partial Public Class frmStatus
                                     ' This is the number of whole days from today to the expiry
                                     ' date. An expiry on the 20th seen on the 12th shows 8. Any
                                     ' part of a day is dropped.
-                                    Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                    Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                     Node.Nodes.Add("ci_bi_notificare" & oIDAngajat.ToString, "Cartea/buletinul de identitate seria " & oCib_ID.ToString & ", nr. " & oCiPi_NrCarte.ToString & ", eliberat la data de " & Format(oDataEliberarii, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 42, 42)
                                     Node.Nodes("ci_bi_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                     nAngajati_AlerteInPerioadaNotificare += 1
@@ -165,10 +164,9 @@ Partial Public Class frmStatus
                     Else
                         If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                             If oNotificareInAvans.ToString <> "0" Then
-                                Dim dSoon As Date = dCurrentDate
                                 If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                     bAlertFound = True
-                                    Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                    Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                     Node.Nodes.Add("permis_notificare" & oIDAngajat.ToString, "Permisul de conducere seria " & oPC_Seria.ToString & ", categoria " & oPC_Categoria.ToString & ", eliberat la data de " & Format(oDataEliberarii, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 6, 6)
                                     Node.Nodes("permis_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                     nAngajati_AlerteInPerioadaNotificare += 1
@@ -242,10 +240,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("analize_notificare" & oIDAngajat.ToString, "Analizele medicale efectuate în localitatea " & oLocalitatea.ToString & ", în cadrul unității sanitare " & oUnitateaSanitara.ToString & " cu certificatul medical nr. " + oNrCertMedical.ToString & ", pe data de " + Format(oDataEfectuarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 10, 10)
                                             Node.Nodes("analize_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -272,10 +269,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("examen_notificare" & oIDAngajat.ToString, "Examenul psihologic efectuat în localitatea " & oLocalitatea.ToString & ", în cadrul unității sanitare " & oUnitateaSanitara.ToString & " cu certificatul medical nr. " + oNrCertMedical.ToString & ", pe data de " + Format(oDataEfectuarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 10, 10)
                                             Node.Nodes("examen_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -302,10 +298,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("atestatTA_notificare" & oIDAngajat.ToString, "Atestatul transport agabaritic eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
                                             Node.Nodes("atestatTA_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -333,10 +328,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("instructaj_notificare" & oIDAngajat.ToString, "Instructajul periodic efectuat ultima dată pe " & Format(oDataUltimaInstructaj, "dd.MM.yyyy") & ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 6, 6)
                                             Node.Nodes("instructaj_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -360,10 +354,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("cazier_notificare" & oIDAngajat.ToString, "Valabilitatea cazierului juridic se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 6, 6)
                                             Node.Nodes("cazier_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -390,10 +383,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("certificatADR_notificare" & oIDAngajat.ToString, "Certificatul ADR eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrCertificat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
                                             Node.Nodes("certificatADR_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -420,10 +412,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("atestat_notificare" & oIDAngajat.ToString, "Atestatul profesional eliberat de " & oEliberatDe.ToString & ", în localitatea " & oLocalitatea.ToString & " cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
                                             Node.Nodes("atestat_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -449,10 +440,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("atestatTP_notificare" & oIDAngajat.ToString, "Atestatul transport persoane eliberat de " & oEliberatDe.ToString & ", cu nr. " + oNrAtestat.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
                                             Node.Nodes("atestatTP_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1
@@ -479,10 +469,9 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If oNotificareInAvans.ToString <> "0" Then
-                                        Dim dSoon As Date = dCurrentDate
                                         If compareDates(dCurrentDate.AddDays((-1 * CInt(oNotificareInAvans.ToString)) - 1), Today) = DateCompareType.Passed Then
                                             bAlertFound = True
-                                            Dim countDown As TimeSpan = dSoon.Subtract(Date.Today)
+                                            Dim countDown As TimeSpan = dCurrentDate.Subtract(Date.Today)
                                             Node.Nodes.Add("CES_notificare" & oIDAngajat.ToString, "Cardul european de sănătate nr. " & oNrCard.ToString & ", emis de" & oEliberatDe.ToString & ", pe data de " + Format(oDataEliberarii, "dd.MM.yyyy") + ", se află în perioada de notificare! Mai sunt " & countDown.Days.ToString & " zile până expiră!", 8, 8)
                                             Node.Nodes("CES_notificare" & oIDAngajat.ToString).ForeColor = Color.DarkOrange
                                             nAngajati_AlerteInPerioadaNotificare += 1

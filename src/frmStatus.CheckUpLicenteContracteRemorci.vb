@@ -95,7 +95,6 @@ Partial Public Class frmStatus
                             If vNodeNotificareInAvans.ToString <> "0" Then
                                 ' The notice date equals the expiry date, so the day count shown
                                 ' is the time left until expiry.
-                                Dim dtDataNotificare As Date = dtDataLicenta
                                 ' The threshold is expiry minus (notice + 1) days. With 10 days'
                                 ' notice it lies 11 days before expiry, and the alert shows once
                                 ' compareDates reports that day as Passed against today.
@@ -103,7 +102,7 @@ Partial Public Class frmStatus
                                     Dim dtDiferenta As TimeSpan
                                     ' Both values are dates, so Days counts the whole days left
                                     ' until expiry. An expiry five days after today gives 5.
-                                    dtDiferenta = dtDataNotificare.Subtract(Date.Today)
+                                    dtDiferenta = dtDataLicenta.Subtract(Date.Today)
                                     nodDataAbonament.Nodes.Add("licenta_notificare" & vNodeLicentaID.ToString, "Licenţa '" & vNodeDenumire.ToString & "', seria '" & vNodeSerie & "', numărul " & vNodeNumar & ", emisă la data " & Format(vNodeAbonamentDeLa, "dd.MM.yyyy") & ", cu posesorul '" & vNodePosesor.ToString & "', va expira pe data de " & Format(vNodeAbonamentPanaLa, "dd.MM.yyyy") & "! Mai sunt " & dtDiferenta.Days.ToString & " zile până expiră!", 8, 8)
                                     nodDataAbonament.Nodes("licenta_notificare" & vNodeLicentaID.ToString).ForeColor = Color.DarkOrange
                                     General.nLicente_AlerteInPerioadaNotificare = General.nLicente_AlerteInPerioadaNotificare + 1
@@ -221,10 +220,9 @@ Partial Public Class frmStatus
                             ' A NULL column reads as an empty string through ToString, while 0
                             ' still runs the check with a threshold one day before expiry.
                             If vNodeNotificareInAvans.ToString <> "" Then
-                                Dim dtDataNotificare As Date = dtDataContract
                                 If General.compareDates(dtDataContract.AddDays(-1 * CInt(vNodeNotificareInAvans.ToString) - 1), Date.Today) = DateCompareType.Passed Then
                                     Dim dtDiferenta As TimeSpan
-                                    dtDiferenta = dtDataNotificare.Subtract(Date.Today)
+                                    dtDiferenta = dtDataContract.Subtract(Date.Today)
                                     nodDataContract.Nodes.Add("contract_notificare" & vNodeContracteID.ToString, "Contractul " & vNodeNrContract.ToString & "\" & Format(vNodeDataContract, "dd.MM.yyyy") & ", încheiat cu '" & vNodeFurnizor.ToString & "' va expira pe data de " & Format(vNodeDataExpirare, "dd.MM.yyyy") & ". Mai sunt " & dtDiferenta.Days.ToString & " zile până expiră!", 23, 23)
                                     nodDataContract.Nodes("contract_notificare" & vNodeContracteID.ToString).ForeColor = Color.DarkOrange
                                     General.nContracte_AlerteInPerioadaNotificare = General.nContracte_AlerteInPerioadaNotificare + 1
@@ -369,10 +367,9 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If vNodeCI_NotificareaInAvans.ToString <> "0" Then
-                                        Dim dtDataNotificare As Date = dtDataExpirare
                                         If General.compareDates(dtDataExpirare.AddDays(-1 * CInt(vNodeCI_NotificareaInAvans.ToString) - 1), Date.Today) = DateCompareType.Passed Then
                                             Dim dtDiferenta As TimeSpan
-                                            dtDiferenta = dtDataNotificare.Subtract(Date.Today)
+                                            dtDiferenta = dtDataExpirare.Subtract(Date.Today)
                                             nodRemorca.Nodes.Add("CI_notificare" & vNodeRemorcaID.ToString, "Certificatul de înmatriculare emis la data de " & Format(vNodeCI_DataInmatricularii, "dd.MM.yyyy") & ", se află în perioada de notificare! Mai sunt " & dtDiferenta.Days.ToString & " zile până expiră!", 6, 6)
                                             nodRemorca.Nodes("CI_notificare" & vNodeRemorcaID.ToString).ForeColor = Color.DarkOrange
                                             General.nRemorci_AlerteInPerioadaNotificare = General.nRemorci_AlerteInPerioadaNotificare + 1
@@ -400,10 +397,9 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If vNodeCL_NotificareaInAvans.ToString <> "0" Then
-                                        Dim dtDataNotificare As Date = dtDataExpirare
                                         If General.compareDates(dtDataExpirare.AddDays(-1 * CInt(vNodeCL_NotificareaInAvans.ToString) - 1), Date.Today) = DateCompareType.Passed Then
                                             Dim dtDiferenta As TimeSpan
-                                            dtDiferenta = dtDataNotificare.Subtract(Date.Today)
+                                            dtDiferenta = dtDataExpirare.Subtract(Date.Today)
                                             nodRemorca.Nodes.Add("CL_notificare" & vNodeRemorcaID.ToString, "Contracul de leasing nr. " & vNodeCL_NrContract.ToString & "\" & Format(vNodeCL_DataContract, "dd.MM.yyyy") & ", se află în perioada de notificare! Mai sunt " & dtDiferenta.Days.ToString & " zile până expiră!", 8, 8)
                                             nodRemorca.Nodes("CL_notificare" & vNodeRemorcaID.ToString).ForeColor = Color.DarkOrange
                                             General.nRemorci_AlerteInPerioadaNotificare = General.nRemorci_AlerteInPerioadaNotificare + 1
@@ -433,10 +429,9 @@ Partial Public Class frmStatus
                         Else
                             If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                 If vNodeAsig_NotificareInAvans.ToString <> "0" Then
-                                    Dim dtDataNotificare As Date = dtDataExpirare
                                     If General.compareDates(dtDataExpirare.AddDays(-1 * CInt(vNodeAsig_NotificareInAvans.ToString) - 1), Date.Today) = DateCompareType.Passed Then
                                         Dim dtDiferenta As TimeSpan
-                                        dtDiferenta = dtDataNotificare.Subtract(Date.Today)
+                                        dtDiferenta = dtDataExpirare.Subtract(Date.Today)
                                         nodRemorca.Nodes.Add("Asig_notificare" & vNodeRemorcaID.ToString, "Poliţa de asigurare nr. " & vNodeAsig_NrPolita.ToString & ", încheiată la data de " & Format(vNodeAsig_ValabilaDeLa, "dd.MM.yyyy") & ", cu " & vNodeAsig_Asigurator.ToString & ", se află în perioada de notificare! Mai sunt " & dtDiferenta.Days.ToString & " zile până expiră!", 8, 8)
                                         nodRemorca.Nodes("Asig_notificare" & vNodeRemorcaID.ToString).ForeColor = Color.DarkOrange
                                         General.nRemorci_AlerteInPerioadaNotificare = General.nRemorci_AlerteInPerioadaNotificare + 1
@@ -463,10 +458,9 @@ Partial Public Class frmStatus
                         Else
                             If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                 If vNodeCT_NotificareInAvans.ToString <> "0" Then
-                                    Dim dtDataNotificare As Date = dtDataExpirare
                                     If General.compareDates(dtDataExpirare.AddDays(-1 * CInt(vNodeCT_NotificareInAvans.ToString) - 1), Date.Today) = DateCompareType.Passed Then
                                         Dim dtDiferenta As TimeSpan
-                                        dtDiferenta = dtDataNotificare.Subtract(Date.Today)
+                                        dtDiferenta = dtDataExpirare.Subtract(Date.Today)
                                         nodRemorca.Nodes.Add("CT_notificare" & vNodeRemorcaID.ToString, "Controlul tehnic executat de către " & vNodeCT_Executant.ToString & ", valabil de la data de " & Format(vNodeCT_ValabilaDeLa, "dd.MM.yyyy") & ", se află în perioada de notificare! Mai sunt " & dtDiferenta.Days.ToString & " zile până expiră!", 8, 8)
                                         nodRemorca.Nodes("CT_notificare" & vNodeRemorcaID.ToString).ForeColor = Color.DarkOrange
                                         General.nRemorci_AlerteInPerioadaNotificare = General.nRemorci_AlerteInPerioadaNotificare + 1

@@ -290,10 +290,9 @@ Partial Public Class frmStatus
                                     If nNotificare.ToString <> "0" Then
                                         ' The planned date itself is the expiry date used for the
                                         ' days-left count.
-                                        Dim dDataExpirare = dData
                                         If compareDates(dData.AddDays(-1 * CInt(nNotificare.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim tspLimitaZile As TimeSpan
-                                            tspLimitaZile = dDataExpirare.Subtract(Today)
+                                            tspLimitaZile = dData.Subtract(Today)
                                             tnUtilaj.Nodes.Add("ISCIR_notificare" & nISCIR_ID.ToString, "Autorizarea ISCIR planificată pe data de " & Format(dDataPlanificare, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & tspLimitaZile.Days.ToString & " zile!", 2, 2)
                                             tnUtilaj.Nodes("ISCIR_notificare" & nISCIR_ID.ToString).ForeColor = System.Drawing.Color.DarkOrange
                                         End If
@@ -345,12 +344,11 @@ Partial Public Class frmStatus
                                 'Verificarea metrologica a echipamentului ... planificata pe data de ... se afla in perioada de notificare! Mai sunt ... zile!
                                 If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                     If nNotificareInAvans.ToString <> "0" Then
-                                        Dim dDataExpirare = dData
                                         If compareDates(dData.AddDays(-1 * CInt(nNotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             ' The days left are counted from today to the planned
                                             ' date, not to the shifted start of the window.
                                             Dim tspLimitaZile As TimeSpan
-                                            tspLimitaZile = dDataExpirare.Subtract(Today)
+                                            tspLimitaZile = dData.Subtract(Today)
                                             tnUtilaj.Nodes.Add("VM_notificare" & nVerificareMetrologicaID.ToString, "Verificarea metrologică a echipamentului '" & s_Echipament.ToString & "' planificată pe data de " & Format(dVerificarePlanificataPe, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & tspLimitaZile.Days.ToString & " zile!", 4, 4)
                                             tnUtilaj.Nodes("VM_notificare" & nVerificareMetrologicaID.ToString).ForeColor = System.Drawing.Color.DarkOrange
                                         End If
@@ -412,10 +410,9 @@ Partial Public Class frmStatus
                                     '... va expira pe data de ...
                                     If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                         If s_NotificareInAvansZile.ToString <> "0" Then
-                                            Dim dDataExpirare = dData
                                             If compareDates(dData.AddDays(-1 * CInt(s_NotificareInAvansZile.ToString) - 1), Today) = DateCompareType.Passed Then
                                                 Dim tspLimitaZile As TimeSpan
-                                                tspLimitaZile = dDataExpirare.Subtract(Today)
+                                                tspLimitaZile = dData.Subtract(Today)
                                                 tnUtilaj.Nodes.Add("alerta_notificare_zile" & nAlertaID.ToString, "Alerta '" & s_Descriere.ToString & "',  va expira pe data de " & Format(d_Data, "dd.MM.yyyy") & "! Mai sunt " & tspLimitaZile.Days.ToString & " zile până la termen!", 5, 5)
                                                 tnUtilaj.Nodes("alerta_notificare_zile" & nAlertaID.ToString).ForeColor = System.Drawing.Color.DarkOrange
                                             End If
@@ -496,12 +493,11 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                     If nNotificareInAvans.ToString <> "0" Then
-                                        Dim dDataExpirare = dData
                                         ' With DataExpirarii on 30.09 and an advance of 14 days,
                                         ' the date compared against today is 15.09.
                                         If compareDates(dData.AddDays(-1 * CInt(nNotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim tspLimitaZile As TimeSpan
-                                            tspLimitaZile = dDataExpirare.Subtract(Today)
+                                            tspLimitaZile = dData.Subtract(Today)
                                             'Polița de asigurări ... - numărul ..., încheiată cu ... la data de ..., va expira pe data de ...! Mai sunt ... zile până expiră!
                                             tnUtilaj.Nodes.Add("politaAlteAsigurari_notificare" & nAsigurareID.ToString, "Polița de asigurări '" & s_Denumire.ToString & "' - numărul " & nNrPolita.ToString & ", încheiată cu '" & s_Asigurator.ToString & "' la data de " & Format(d_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(d_DataExpirarii, "dd.MM.yyyy") & "! Mai sunt " & tspLimitaZile.Days.ToString & " zile până expiră!", 6, 6)
                                             tnUtilaj.Nodes("politaAlteAsigurari_notificare" & nAsigurareID.ToString).ForeColor = System.Drawing.Color.DarkOrange
@@ -557,12 +553,11 @@ Partial Public Class frmStatus
                             Else
                                 If chkDoarAlerteDepasite.CheckState = System.Windows.Forms.CheckState.Unchecked Then
                                     If s_NotificareInAvans.ToString <> "0" Then
-                                        Dim dDataExpirare = dData
                                         ' With ValabilPanaLa on 31.03 and an advance of 7 days,
                                         ' the date compared against today is 23.03.
                                         If compareDates(dData.AddDays(-1 * CInt(s_NotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
                                             Dim tspLimitaZile As TimeSpan
-                                            tspLimitaZile = dDataExpirare.Subtract(Today)
+                                            tspLimitaZile = dData.Subtract(Today)
                                             'Plata aferentă poliței de asigurări numărul .., încheiată cu ... valabila de la data de ... până la data de ..., va expira pe data de ...! Mai sunt ... pana expira plata!
                                             tnUtilaj.Nodes.Add("plata_politaAlteAsigurari_notificare" & nValabilitatePlata_ID.ToString, "Plata aferentă poliței de asigurări numărul " & s_NumarPolita.ToString & ", încheiată cu '" & s_Asigurator.ToString & "' valabila de la data de " & Format(d_ValabilDeLa, "dd.MM.yyyy") & ",  va expira pe data de " & Format(d_ValabilPanaLa, "dd.MM.yyyy") & "! Mai sunt " & tspLimitaZile.Days.ToString & " zile până expiră!", 6, 6)
                                             tnUtilaj.Nodes("plata_politaAlteAsigurari_notificare" & nValabilitatePlata_ID.ToString).ForeColor = System.Drawing.Color.DarkOrange

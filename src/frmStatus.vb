@@ -130,7 +130,6 @@ Partial Public Class frmStatus
                                 ' A notice of 0 days turns the early warning off, leaving only the
                                 ' overdue test.
                                 If CertInmatrNotif.ToString <> "0" Then
-                                    Dim dateNtfy As DateTime = dw
                                     ' The window starts N + 1 days before the deadline, since -1 *
                                     ' N - 1 is -(N + 1). With an expiry on 20.03 and 10 days'
                                     ' notice, the date passed to compareDates is 09.03. The
@@ -142,7 +141,7 @@ Partial Public Class frmStatus
                                         ' deadline of 20.03 seen on 14.03 gives 6. Any time of day
                                         ' on the deadline is dropped by .Days, so 20.03 15:00
                                         ' still gives 6.
-                                        Dim WarningLength1 As TimeSpan = dateNtfy.Subtract(Today)
+                                        Dim WarningLength1 As TimeSpan = dw.Subtract(Today)
                                         nodeAuto.Nodes.Add("cert_inmatric_notificare" & MainID.ToString, "Certificatul de înmatriculare va expira pe data de " & Format(CertInmatr, "dd.MM.yyyy") & "! Mai sunt " & WarningLength1.Days.ToString & " zile până expiră!", 8, 8)
                                         nodeAuto.Nodes.Item("cert_inmatric_notificare" & MainID.ToString).ForeColor = Color.DarkOrange
                                         nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -189,11 +188,10 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NotifCC.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = ExpCC
                                         ' Same window as the certificate: a 30-day notice on a
                                         ' card expiring 31.12 tests the date 30.11.
                                         If compareDates(ExpCC.AddDays(-1 * CInt(NotifCC.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength1 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength1 As TimeSpan = ExpCC.Subtract(Today)
                                             nodeAuto.Nodes.Add("card_carb_notificare" & MainID.ToString, "Cardul de carburant cu numărul '" & NumarCC & "' va expira pe data de " & Format(ExpCC, "dd.MM.yyyy") & "! Mai sunt " & WarningLength1.Days.ToString & " zile până expiră!", 8, 8)
                                             nodeAuto.Nodes.Item("card_carb_notificare" & MainID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -411,9 +409,8 @@ Partial Public Class frmStatus
                                     ' empty text, which is not "0", so it reaches CInt, which
                                     ' throws and ends this section for the vehicle.
                                     If NotificareInlocuireAnvelopa.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(NotificareInlocuireAnvelopa.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength1 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength1 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("alertare_inlocuire_anvelopa_notificare" & anvID.ToString, "Data înlocuirii anvelopei (" & Format(DataInlocuireAnvelopa, "dd.MM.yyyy") & ") cu seria '" & anvSerie.ToString & "' se află în perioada de notificare! Au mai rămas " & WarningLength1.Days.ToString & " zile!", 43, 43)
                                             nodeAuto.Nodes.Item("alertare_inlocuire_anvelopa_notificare" & anvID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -466,9 +463,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NotificareInAvansImpozit.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansImpozit.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength3 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength3 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("impozit_notificare" & ImpID.ToString, "Data plății impozitului (" & Format(ImpozitData, "dd.MM.yyyy") & ") către '" & Catre.ToString & "' se află în perioada de notificare! Mai sunt " & WarningLength3.Days.ToString & " zile până la termen!", 7, 7)
                                             nodeAuto.Nodes.Item("impozit_notificare" & ImpID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -518,9 +514,8 @@ Partial Public Class frmStatus
                         Else
                             If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                 If ntfwDDP.ToString <> "0" Then
-                                    Dim dateNtfy As DateTime = dw
                                     If compareDates(dw.AddDays(-1 * CInt(ntfwDDP.ToString) - 1), Today) = DateCompareType.Passed Then
-                                        Dim WarningLength4 As TimeSpan = dateNtfy.Subtract(Today)
+                                        Dim WarningLength4 As TimeSpan = dw.Subtract(Today)
                                         nodeAuto.Nodes.Add("controlDDP_notificare" & DDPID.ToString, "Dispozitivul de plată furnizat de '" & FurnizorDDP.ToString & "', tip '" & TipDDP.ToString & "', seria '" & serieDDP.ToString & "',  trebuie controlat pe data de " & Format(DataControlDDP, "dd.MM.yyyy") & "! Mai sunt " & WarningLength4.Days.ToString & " zile până expiră!", 33, 33)
                                         nodeAuto.Nodes.Item("controlDDP_notificare" & DDPID.ToString).ForeColor = Color.DarkOrange
                                         nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -576,9 +571,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If MDP_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(MDP_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength5 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength5 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("MDP_notificare" & MDPID.ToString, "Mijlocul de plată de tip '" & MDP_Tip.ToString & "', cu numărul " & MDP_Numar.ToString & ", furnizat de '" & MDP_Furnizor.ToString & "' valabil din " & Format(MDP_ValabilDin, "dd.MM.yyyy") & ", va expira pe data de " & Format(MDP_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength5.Days.ToString & " zile până expiră!", 34, 34)
                                             nodeAuto.Nodes.Item("MDP_notificare" & MDPID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -631,9 +625,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CASCO_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(CASCO_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength6 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength6 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaCASCO_notificare" & CASCO_ID.ToString, "Polița de asigurări 'CASCO' - numărul " & CASCO_NrPolita.ToString & ", încheiată cu '" & CASCO_Asigurator.ToString & "' la data de " & Format(CASCO_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CASCO_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength6.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaCASCO_notificare" & CASCO_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -685,9 +678,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If PayCASCO_ntfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(PayCASCO_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength7 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength7 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("plata_politaCASCO_notificare" & PayCASCO_Id.ToString, "Plata aferentă poliței de asigurări 'CASCO' - numărul " & PayCASCO_NrPolita.ToString & ", încheiată cu '" & PayCASCO_Asigurator.ToString & "' valabila de la data de " & Format(PayCASCO_ValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(PayCASCO_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength7.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("plata_politaCASCO_notificare" & PayCASCO_Id.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -739,9 +731,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If RCA_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(RCA_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength8 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength8 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaRCA_notificare" & RCA_ID.ToString, "Polița de asigurări 'RCA' - numărul " & RCA_NrPolita.ToString & ", încheiată cu '" & RCA_Asigurator.ToString & "' la data de " & Format(RCA_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(RCA_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength8.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaRCA_notificare" & RCA_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -793,9 +784,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CMR_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(CMR_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength9 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength9 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaCMR_notificare" & CMR_ID.ToString, "Polița de asigurări 'CMR' - numărul " & CMR_NrPolita.ToString & ", încheiată cu '" & CMR_Asigurator.ToString & "' la data de " & Format(CMR_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CMR_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength9.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaCMR_notificare" & CMR_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -847,9 +837,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If PayCMR_ntfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(PayCMR_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength10 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength10 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("plata_politaCMR_notificare" & PayCMR_Id.ToString, "Plata aferentă poliței de asigurări 'CMR' - numărul " & PayCMR_NrPolita.ToString & ", încheiată cu '" & PayCMR_Asigurator.ToString & "' valabila de la data de " & Format(PayCMR_ValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(PayCMR_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength10.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("plata_politaCMR_notificare" & PayCMR_Id.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -901,9 +890,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If AAP_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(AAP_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength11 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength11 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaAAP_notificare" & AAP_ID.ToString, "Polița de asigurări accidente persoane - numărul " & AAP_NrPolita.ToString & ", încheiată cu '" & AAP_Asigurator.ToString & "' la data de " & Format(AAP_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(AAP_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength11.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaAAP_notificare" & AAP_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -955,9 +943,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ABC_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(ABC_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength12 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength12 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaABC_notificare" & ABC_ID.ToString, "Polița de asigurări bagaje și călători - numărul " & ABC_NrPolita.ToString & ", încheiată cu '" & ABC_Asigurator.ToString & "' la data de " & Format(ABC_ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(ABC_DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength12.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaABC_notificare" & ABC_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1009,9 +996,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength13 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength13 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("politaAlteAsigurari_notificare" & ID.ToString, "Polița de asigurări '" & Denumire.ToString & "' - numărul " & NrPolita.ToString & ", încheiată cu '" & Asigurator.ToString & "' la data de " & Format(ValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(DataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength13.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("politaAlteAsigurari_notificare" & ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1063,9 +1049,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If PayOtherSurancesNtfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(PayOtherSurancesNtfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength14 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength14 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("plata_politaAlteAsigurari_notificare" & PayOtherSurancesId.ToString, "Plata aferentă poliței de asigurări numărul " & PayOtherSurancesNrPolita.ToString & ", încheiată cu '" & PayOtherSurancesAsigurator.ToString & "' valabila de la data de " & Format(PayOtherSurancesValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(PayOtherSurancesValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength14.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("plata_politaAlteAsigurari_notificare" & PayOtherSurancesId.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1115,9 +1100,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If RovinNotificareInAvans.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(RovinNotificareInAvans.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength18 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength18 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("rovinieta_notificare" & RovinId.ToString, "Rovinieta valabilă de la data de " & Format(RovinValabilDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(RovinDataExpirare, "dd.MM.yyyy") & "! Mai sunt " & WarningLength18.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("rovinieta_notificare" & RovinId.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1178,9 +1162,8 @@ Partial Public Class frmStatus
                                         ' A day notice of 0 leaves only the overdue alert for the
                                         ' dated part.
                                         If NotificareInAvansZile.ToString <> "0" Then
-                                            Dim dateNtfy As DateTime = dw
                                             If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansZile.ToString) - 1), Today) = DateCompareType.Passed Then
-                                                Dim WarningLength15 As TimeSpan = dateNtfy.Subtract(Today)
+                                                Dim WarningLength15 As TimeSpan = dw.Subtract(Today)
                                                 nodeAuto.Nodes.Add("alerta_notificare_zile" & AlertaID.ToString, "Alerta '" & Descriere.ToString & "',  va expira pe data de " & Format(AlertaData, "dd.MM.yyyy") & "! Mai sunt " & WarningLength15.Days.ToString & " zile până la termen!", 27, 27)
                                                 nodeAuto.Nodes.Item("alerta_notificare_zile" & AlertaID.ToString).ForeColor = Color.DarkOrange
                                                 nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1253,9 +1236,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ITPNtfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(ITPNtfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength19 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength19 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("itp_notificare" & ITPID.ToString, "ITP-ul planificat pe data de " & Format(ITPData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength19.Days.ToString & " zile!", 12, 12)
                                             nodeAuto.Nodes.Item("itp_notificare" & ITPID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1304,9 +1286,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ITPINtfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(ITPINtfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength20 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength20 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("ITPI_notificare" & ITPIID.ToString, "ITPI-ul planificat pe data de " & Format(ITPIData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength20.Days.ToString & " zile!", 28, 28)
                                             nodeAuto.Nodes.Item("ITPI_notificare" & ITPIID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1354,9 +1335,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If IppNtfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(IppNtfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength21 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength21 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("IPP_notificare" & IppID.ToString, "Inspecția pentru poluare planificată pe data de " & Format(IppData, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength21.Days.ToString & " zile!", 30, 30)
                                             nodeAuto.Nodes.Item("IPP_notificare" & IppID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1404,9 +1384,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ADR_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(ADR_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength22 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength22 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("ADR_notificare" & ADR_ID.ToString, "Agreerea ADR planificată pe data de " & Format(ADR_DataPlanificare, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength22.Days.ToString & " zile!", 32, 32)
                                             nodeAuto.Nodes.Item("ADR_notificare" & ADR_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1454,9 +1433,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If ATP_Notificare.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(ATP_Notificare.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength23 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength23 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("ATP_notificare" & ATP_ID.ToString, "Agreerea ATP planificată pe data de " & Format(ATP_DataPlanificare, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength23.Days.ToString & " zile!", 31, 31)
                                             nodeAuto.Nodes.Item("ATP_notificare" & ATP_ID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1507,9 +1485,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CertCPS_ntfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(CertCPS_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength24 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength24 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("certificatCS_notificare" & CertCPS_Id.ToString, "Certificatul de clasificare pe stele - numărul " & CertCPS_Nr.ToString & ", încheiat la data de " & Format(CertCPS_ValDin, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CertCPS_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength24.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("certificatCS_notificare" & CertCPS_Id.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1560,9 +1537,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If CertCPC_ntfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(CertCPC_ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength25 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength25 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("certificatCat_notificare" & CertCPC_Id.ToString, "Certificatul de clasificare pe categorii - numărul " & CertCPC_Nr.ToString & ", încheiat la data de " & Format(CertCPC_DataEliberarii, "dd.MM.yyyy") & ",  va expira pe data de " & Format(CertCPC_ValPana, "dd.MM.yyyy") & "! Mai sunt " & WarningLength25.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("certificatCat_notificare" & CertCPC_Id.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1611,9 +1587,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NotificareInAvansRata.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(NotificareInAvansRata.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("rata_notificare" & RataID.ToString, "Plata ratei planificată pe data de " & Format(Plata, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength.Days.ToString & " zile!", 19, 19)
                                             nodeAuto.Nodes.Item("rata_notificare" & RataID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1666,9 +1641,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If NtfyCopiiCDPLP.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(NtfyCopiiCDPLP.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength27 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength27 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("copie_conforma_notificare" & CopieConformaID.ToString, "Copia conformă seria " & CopieConformaSeria.ToString & " numărul " & CopieConformaNr.ToString & ", pentru '" & TipCopieConformaL.ToString & "',  va expira pe data de " & Format(ValPanaCopiiCDPLP, "dd.MM.yyyy") & "! Mai sunt " & WarningLength27.Days.ToString & " zile până expiră!", 7, 7)
                                             nodeAuto.Nodes.Item("copie_conforma_notificare" & CopieConformaID.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1
@@ -1718,9 +1692,8 @@ Partial Public Class frmStatus
                             Else
                                 If Me.chkDoarAlerteDepasite.CheckState = CheckState.Unchecked Then
                                     If VM_Ntfy.ToString <> "0" Then
-                                        Dim dateNtfy As DateTime = dw
                                         If compareDates(dw.AddDays(-1 * CInt(VM_Ntfy.ToString) - 1), Today) = DateCompareType.Passed Then
-                                            Dim WarningLength28 As TimeSpan = dateNtfy.Subtract(Today)
+                                            Dim WarningLength28 As TimeSpan = dw.Subtract(Today)
                                             nodeAuto.Nodes.Add("VM_notificare" & VM_Id.ToString, "Verificarea metrologică a echipamentului '" & VM_Echipament.ToString & "' planificată pe data de " & Format(VM_Planificat, "dd.MM.yyyy") & " se află în perioada de notificare! Mai sunt " & WarningLength28.Days.ToString & " zile!", 25, 25)
                                             nodeAuto.Nodes.Item("VM_notificare" & VM_Id.ToString).ForeColor = Color.DarkOrange
                                             nAuto_AlerteInPerioadaNotificare = nAuto_AlerteInPerioadaNotificare + 1

@@ -136,7 +136,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
                 Me.Cursor = Cursors.WaitCursor
 
                 ' *** Continut e-mail
-                Dim BodyText, BodyMail As String
+                Dim BodyText As String
 
                 BodyText = "Stimate Domnule/ Stimată Doamnă, " & vbNewLine & vbNewLine & _
                            "Următoarele notificări din autoMinder necesită atenția dumneavoastră:"
