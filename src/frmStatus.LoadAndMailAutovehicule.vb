@@ -354,18 +354,18 @@ Partial Public Class frmStatus
             LogIt("EROARE: Nu a fost setat portul serverului SMTP! Verificaţi setările aplicaţiei (butonul 'Opțiuni')!")
             End
         End If
-        Dim SmtpClient_ As New System.Net.Mail.SmtpClient(sSMTPHost, sSMTPPort)
-        SmtpClient_.DeliveryMethod = SmtpDeliveryMethod.Network
+        Dim mailClient As New System.Net.Mail.SmtpClient(sSMTPHost, sSMTPPort)
+        mailClient.DeliveryMethod = SmtpDeliveryMethod.Network
 
         If bAuthSMTP Then
-            SmtpClient_.UseDefaultCredentials = False
-            SmtpClient_.Credentials = New System.Net.NetworkCredential(sSMTPUser, sSMTPPass)
+            mailClient.UseDefaultCredentials = False
+            mailClient.Credentials = New System.Net.NetworkCredential(sSMTPUser, sSMTPPass)
         End If
 
         '---------------------------------------
         'verific si SSL
         If bSMTPServerSSLAuthenitification Then
-            SmtpClient_.EnableSsl = True
+            mailClient.EnableSsl = True
         End If
 
         '---------------------------------------
@@ -408,7 +408,7 @@ Partial Public Class frmStatus
                         eMail.Body = sMesajNotificare
                         eMail.IsBodyHtml = False
 
-                        SmtpClient_.Send(eMail)
+                        mailClient.Send(eMail)
                         nEmailuriExpediateCatreDestinatar += 1
                     Catch exEmail As Exception
                         LogIt("Eroare la expediere către '" & dgvNotificariAutovehicule.Rows(i).Cells(2).Value.ToString & "': " & exEmail.Message)
@@ -455,7 +455,7 @@ Partial Public Class frmStatus
     End Sub
 
 #Region "Code de ajutor eliminat la optimizare"
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDoarAlerteDepasite.CheckedChanged
+    Private Sub chkDoarAlerteDepasite_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles chkDoarAlerteDepasite.CheckedChanged
         DoCheckUp_Autovehicule()
         DoCheckUp_Utilaje()
     End Sub

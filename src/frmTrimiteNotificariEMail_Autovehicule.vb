@@ -8,7 +8,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
     ''' The grid uses EditProgrammatically, so clicks cannot change the check column by themselves.
     ''' This handler flips the value of column 0 on the clicked row.
     ''' </summary>
-    Private Sub DataGridView1_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvListaNotificari.CellContentClick
+    Private Sub dgvListaNotificari_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvListaNotificari.CellContentClick
         On Error Resume Next
         If Not (e.ColumnIndex = 0) Then
         Else
@@ -562,7 +562,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
     ''' The recipient group is enabled only in single-recipient mode. Both recipient fields are
     ''' cleared on every toggle, so a value from one mode never carries into the other.
     ''' </summary>
-    Private Sub CheckBox1_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkTrimiteNotificariDestinatar.CheckedChanged
+    Private Sub chkTrimiteNotificariDestinatar_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkTrimiteNotificariDestinatar.CheckedChanged
         If chkTrimiteNotificariDestinatar.Checked Then
             GroupBox3.Enabled = True
             ToolStripStatusLabel1.Text = "Bifați autovehiculele ale cărora notificări doriți să le trimiteți prin e-mail."
