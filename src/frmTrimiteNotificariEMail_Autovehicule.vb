@@ -10,8 +10,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
     ''' </summary>
     Private Sub dgvListaNotificari_CellContentClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvListaNotificari.CellContentClick
         On Error Resume Next
-        If Not (e.ColumnIndex = 0) Then
-        Else
+        If e.ColumnIndex = 0 Then
             If dgvListaNotificari.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = True Then
                 dgvListaNotificari.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = False
             Else
