@@ -93,8 +93,6 @@ Partial Public Class frmStatus
                             ' A notice of 0 days turns the advance alert off, so only the expiry
                             ' check applies.
                             If vNodeNotificareInAvans.ToString <> "0" Then
-                                ' The notice date equals the expiry date, so the day count shown
-                                ' is the time left until expiry.
                                 ' The threshold is expiry minus (notice + 1) days. With 10 days'
                                 ' notice it lies 11 days before expiry, and the alert shows once
                                 ' compareDates reports that day as Passed against today.
