@@ -384,8 +384,7 @@ Public Class frmTrimiteNotificariEMail_Autovehicule
 
         ToolStripStatusLabel5.Text = "Adresă SMTP: " & sets.GetSetting("AdresaServerSMTP") & " (" & sets.GetSetting("PortServerSMTP") & ")"
 
-        ' The string setting is converted to Boolean implicitly, the same as when sending.
-        If sets.GetSetting("AutentificareSSL") = True Then
+        If sets.GetSetting("AutentificareSSL") = "True" Then
             ToolStripStatusLabel6.Visible = True
         Else
             ToolStripStatusLabel6.Visible = False

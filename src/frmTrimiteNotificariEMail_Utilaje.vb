@@ -188,7 +188,7 @@ Public Class frmTrimiteNotificariEMail_Utilaje
         End If
 
         ToolStripStatusLabel5.Text = "Adresă SMTP: " & AppConfig.GetSetting("AdresaServerSMTP") & " (" & AppConfig.GetSetting("PortServerSMTP") & ")"
-        If CBool(AppConfig.GetSetting("AutentificareSSL")) Then
+        If AppConfig.GetSetting("AutentificareSSL") = "True" Then
             ToolStripStatusLabel6.Visible = True
         Else
             ToolStripStatusLabel6.Visible = False
