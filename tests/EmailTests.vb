@@ -53,6 +53,31 @@ Public Class EmailTests
     End Sub
 
     <Fact>
+    Public Sub BothWindowsOpenBeforeOptionsAreSavedAndAskForTheSmtpServer()
+        Using db As New SqlServerStandIn()
+            Fleet.Insert(db)
+            Dim send As Action(Of Form) = Sub(f)
+                                              f.Controls.Find("cbExpeditor_Nume", True)(0).Text = "Dispecer"
+                                              f.Controls.Find("cbExpeditor_Email", True)(0).Text = "dispecer@example.com"
+                                              For Each button As String In {"Button4", "Button1"}
+                                                  CType(f.Controls.Find(button, True)(0), Button).PerformClick()
+                                              Next
+                                              f.Close()
+                                          End Sub
+            Ui.WhenOpen("frmTrimiteNotificariEMail_Autovehicule", send)
+            Ui.WhenOpen("frmTrimiteNotificariEMail_Utilaje", send)
+            Ui.Run(Sub()
+                       TestEnv.LogIn(db.Server, "admin", "admin")
+                       Program.frmStatus.Button4.PerformClick()
+                       Program.frmStatus.TabControl1.SelectedIndex = 1
+                       Program.frmStatus.Button4.PerformClick()
+                   End Sub)
+            Dim noServer As String = "Nu a fost setată adresa serverului SMTP!" & vbCrLf & "Verificaţi setările aplicaţiei (butonul 'Opțiuni')!"
+            Assert.Equal({noServer, noServer}, Ui.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub VehicleAlertsAreMailedToEachCheckedDriver()
         Using db As New SqlServerStandIn(), smtp As New SmtpServer()
             Fleet.Insert(db)

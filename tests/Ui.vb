@@ -29,17 +29,21 @@ Public Module Ui
         ready.WaitOne()
     End Sub
 
-    ''' <summary>Runs the action on the UI thread and rethrows what it threw.</summary>
+    ''' <summary>
+    ''' Runs the action on the UI thread and rethrows what it threw. A UI thread that a window's
+    ''' failure ended answers no more, which fails the test instead of waiting for ever.
+    ''' </summary>
     Public Sub Run(action As Action)
         Start()
         Dim failure As Exception = Nothing
-        Host.Invoke(Sub()
-                        Try
-                            action()
-                        Catch ex As Exception
-                            failure = ex
-                        End Try
-                    End Sub)
+        Dim done As IAsyncResult = Host.BeginInvoke(Sub()
+                                                        Try
+                                                            action()
+                                                        Catch ex As Exception
+                                                            failure = ex
+                                                        End Try
+                                                    End Sub)
+        If Not done.AsyncWaitHandle.WaitOne(60000) Then Throw New TimeoutException("The UI thread did not answer.")
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
     End Sub
 
